@@ -60,7 +60,7 @@ Public Class Ref_WA_BACre_PKS
             strSPName = "RU_Ref_WA_BAcre_PKS"
         End If
 
-        prmWA_BAcre_PKSID = New SqlParameter("@WABAcrePKSID", SqlDbType.Int)
+        prmWA_BAcre_PKSID = New SqlParameter("@WA_BAcre_PKSID", SqlDbType.Int)
         prmRALTEVIABacreCropID = New SqlParameter("@RALTEVIABacreCropID", SqlDbType.Int)
         prmCFertP = New SqlParameter("@CFertP", SqlDbType.Decimal, 10, 2)
         prmCstP = New SqlParameter("@CstP", SqlDbType.Decimal, 10, 2)
@@ -139,7 +139,7 @@ Public Class Ref_WA_BACre_PKS
     Public Overrides Function deleteItem(ByVal ID As Object) As Boolean
         ' The delete procedure takes only the ID, the message and the return code. No UpdateVer is
         ' sent.
-        Dim prmID As New SqlParameter("@WABAcrePKSID", SqlDbType.Int)
+        Dim prmID As New SqlParameter("@WA_BAcre_PKSID", SqlDbType.Int)
         Dim prmMessage As SqlParameter = New SqlParameter("@ErrorMsg", SqlDbType.VarChar, 255)
         Dim prmReturn As New SqlParameter("RETURN_VALUE", SqlDbType.Int)
         prmMessage.Direction = ParameterDirection.Output

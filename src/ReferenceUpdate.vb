@@ -27,6 +27,7 @@ Public Class ReferenceUpdate
         hsRefTables = New Hashtable
         ' Add throws on a duplicate key, so each table name may be registered only once. Each
         ' entry holds one table object that is reused for both the update and its deletes.
+        hsRefTables.Add("AnalyteGroupAnalyte", New AnalyteGroupAnalyte)
         hsRefTables.Add("AnalyteLabImport", New AnalyteLabImport)
         hsRefTables.Add("AnalyteSoilColourImport", New AnalyteSoilColourImport)
         hsRefTables.Add("AnalyteSoilTextureImport", New AnalyteSoilTextureImport)
