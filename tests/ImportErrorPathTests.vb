@@ -1,10 +1,5 @@
 Public Class ImportErrorPathTests
 
-    Private Shared Function Row(ByVal table As DataTable, ParamArray values As Object()) As DataTable
-        table.Rows.Add(values)
-        Return table
-    End Function
-
     Private Shared Function Errors(ByVal archive As C1ZipFile, ByVal connectionString As String) As List(Of ReferenceUpdate.ReferenceUpdateError)
         Return New ReferenceUpdate.ReferenceUpdate().UpdateTable(archive, connectionString).Cast(Of ReferenceUpdate.ReferenceUpdateError).ToList()
     End Function
@@ -12,7 +7,7 @@ Public Class ImportErrorPathTests
     <Fact>
     Public Sub UnknownManifestLineIsSkippedAndTableWithoutEntriesGivesInitialisationError()
         Dim connectionString As String = NewDatabase()
-        Dim regions As DataTable = Row(NewTable("Ref_Region"), 1, "North", New Byte(7) {}, True)
+        Dim regions As DataTable = TableWith("Ref_Region", {1, "North", New Byte(7) {}, True})
 
         Dim found As List(Of ReferenceUpdate.ReferenceUpdateError) = Errors(NewArchive("NoSuchTable" & vbCrLf & "Ref_Crop" & vbCrLf & "Ref_Region", {regions}), connectionString)
 
@@ -27,10 +22,7 @@ Public Class ImportErrorPathTests
         Dim connectionString As String = NewDatabase()
         ' A test-made rule: a crop's CropTypeID must name another crop.
         Execute(connectionString, "DROP TABLE Ref_Crop; CREATE TABLE Ref_Crop (CropID int NOT NULL PRIMARY KEY, CropTypeID int NULL REFERENCES Ref_Crop (CropID), Description varchar(255) NULL, UpdateVer binary(8) NULL, Active bit NULL)")
-        Dim crops As DataTable = NewTable("Ref_Crop")
-        Row(crops, 1, 2, "Needs the next row", New Byte(7) {}, True)
-        Row(crops, 2, DBNull.Value, "Plain", New Byte(7) {}, True)
-        Row(crops, 3, 99, "Never possible", New Byte(7) {}, True)
+        Dim crops As DataTable = TableWith("Ref_Crop", {1, 2, "Needs the next row", New Byte(7) {}, True}, {2, DBNull.Value, "Plain", New Byte(7) {}, True}, {3, 99, "Never possible", New Byte(7) {}, True})
 
         Dim found As List(Of ReferenceUpdate.ReferenceUpdateError) = Errors(NewArchive("Ref_Crop", {crops}), connectionString)
 

@@ -4,29 +4,13 @@ Public Class ImportTests
         Return {0, 0, 0, 0, 0, 0, 0, n}
     End Function
 
-    Private Shared Function Regions(ParamArray rows As Object()()) As DataTable
-        Dim table As DataTable = NewTable("Ref_Region")
-        For Each row As Object() In rows
-            table.Rows.Add(row)
-        Next
-        Return table
-    End Function
-
-    Private Shared Function Crops(ParamArray rows As Object()()) As DataTable
-        Dim table As DataTable = NewTable("Ref_Crop")
-        For Each row As Object() In rows
-            table.Rows.Add(row)
-        Next
-        Return table
-    End Function
-
     <Fact>
     Public Sub SecondArchiveAddsUpdatesSkipsUnchangedAndDeletesOnTwoTables()
         Dim connectionString As String = NewDatabase()
         Dim library As New ReferenceUpdate.ReferenceUpdate
         Dim first As C1ZipFile = NewArchive("Ref_Region" & vbCrLf & "Ref_Crop" & vbCrLf, {
-            Regions({1, "North", Version(1), True}, {2, "South", Version(1), True}, {3, "East", Version(1), False}),
-            Crops({10, 5, "Wheat", Version(1), True}, {11, 5, "Barley", Version(1), True})})
+            TableWith("Ref_Region", {1, "North", Version(1), True}, {2, "South", Version(1), True}, {3, "East", Version(1), False}),
+            TableWith("Ref_Crop", {10, 5, "Wheat", Version(1), True}, {11, 5, "Barley", Version(1), True})})
         Assert.Empty(library.UpdateTable(first, connectionString))
         ' A local change that keeps UpdateVer: only an update would undo it.
         Execute(connectionString, "UPDATE Ref_Region SET Description = 'Local' WHERE RegionID = 2")
@@ -34,8 +18,8 @@ Public Class ImportTests
         Dim progress As New List(Of String)
         AddHandler library.TableStart, Sub(name, percentage) progress.Add("start " & name & " " & percentage)
         AddHandler library.TableEnd, Sub(name, percentage) progress.Add("end " & name & " " & percentage)
-        Dim regionsNow As DataTable = Regions({1, "North-West", Version(2), False}, {2, "South", Version(1), True}, {4, "West", Version(1), True})
-        Dim cropsNow As DataTable = Crops({10, 6, "Durum", Version(2), False}, {12, 7, "Oats", Version(1), True})
+        Dim regionsNow As DataTable = TableWith("Ref_Region", {1, "North-West", Version(2), False}, {2, "South", Version(1), True}, {4, "West", Version(1), True})
+        Dim cropsNow As DataTable = TableWith("Ref_Crop", {10, 6, "Durum", Version(2), False}, {12, 7, "Oats", Version(1), True})
         Dim errors As ArrayList = library.UpdateTable(NewArchive("Ref_Region" & vbCrLf & "Ref_Crop" & vbCrLf, {regionsNow, cropsNow}), connectionString)
 
         Assert.Empty(errors)

@@ -22,6 +22,15 @@ Public Module SchemaRows
         Return table
     End Function
 
+    ''' <summary>A table of the schema holding the given rows, values in column order.</summary>
+    Public Function TableWith(ByVal name As String, ByVal ParamArray rows As Object()()) As DataTable
+        Dim table As DataTable = NewTable(name)
+        For Each row As Object() In rows
+            table.Rows.Add(row)
+        Next
+        Return table
+    End Function
+
     ''' <summary>Adds a row whose values all derive from seed, so each row and column differs.</summary>
     Public Function AddRow(ByVal table As DataTable, ByVal seed As Integer) As DataRow
         Dim row As DataRow = table.NewRow()

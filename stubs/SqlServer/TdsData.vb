@@ -297,19 +297,6 @@ Friend Class TdsReader
         p.IsOutput = (([Byte]() And 1) = 1)
         Dim code As Byte = CByte([Byte]())
         Select Case code
-            Case &H30, &H34, &H38, &H7F ' TINYINT, SMALLINT, INT, BIGINT
-                Dim size As Integer = If(code = &H30, 1, If(code = &H34, 2, If(code = &H38, 4, 8)))
-                p.Type = New TdsType(TdsType.IntN, size)
-                p.Value = Int(Take(size))
-            Case &H32 ' BIT
-                p.Type = New TdsType(TdsType.BitN, 1)
-                p.Value = [Byte]() <> 0
-            Case &H3E, &H3B ' FLOAT, REAL
-                p.Type = New TdsType(TdsType.FloatN, If(code = &H3E, 8, 4))
-                p.Value = Float(Take(p.Type.Length))
-            Case &H3D ' DATETIME
-                p.Type = New TdsType(TdsType.DateTimeN, 8)
-                p.Value = Moment(Take(8))
             Case TdsType.IntN, TdsType.BitN, TdsType.FloatN, TdsType.DateTimeN
                 p.Type = New TdsType(code, [Byte]())
                 Dim size As Integer = [Byte]()
@@ -350,12 +337,12 @@ Friend Class TdsReader
                 End If
                 p.Type = New TdsType(If(isBinary, TdsType.VarBinary, TdsType.NVarChar), maxLength)
                 p.Value = Decode(data, isBinary, code = TdsType.NVarChar OrElse code = &HEF)
-            Case &H23, &H63, &H22 ' TEXT, NTEXT, IMAGE: a four-byte length
-                Dim maxLength As Integer = Int32()
-                If code <> &H22 Then Take(5)
+            Case &H23, &H63 ' TEXT, NTEXT: a four-byte maximum and length
+                Int32()
+                Take(5)
                 Dim size As Integer = Int32()
-                p.Type = New TdsType(If(code = &H22, TdsType.VarBinary, TdsType.NVarChar), TdsType.MaxLength)
-                p.Value = Decode(If(size = -1, Nothing, Take(size)), code = &H22, code = &H63)
+                p.Type = New TdsType(TdsType.NVarChar, TdsType.MaxLength)
+                p.Value = Decode(If(size = -1, Nothing, Take(size)), False, code = &H63)
             Case Else
                 Throw New NotSupportedException("TDS type 0x" & code.ToString("X2") & " is not supported by the stand-in.")
         End Select
@@ -396,7 +383,6 @@ Friend Class TdsReader
     End Function
 
     Private Shared Function Moment(ByVal data As Byte()) As Object
-        If data.Length = 4 Then Return New DateTime(1900, 1, 1).AddDays(BitConverter.ToUInt16(data, 0)).AddMinutes(BitConverter.ToUInt16(data, 2))
         Dim ticks As Long = CLng(Math.Round(BitConverter.ToUInt32(data, 4) * TimeSpan.TicksPerSecond / 300.0))
         Return New DateTime(1900, 1, 1).AddDays(BitConverter.ToInt32(data, 0)).AddTicks(ticks)
     End Function

@@ -81,8 +81,8 @@ Friend Class TdsSession
                         Send(w)
                 End Select
             Loop
-        Catch ex As IOException
-            ' The client went away.
+        Catch ex As Exception
+            ' The client went away, or sent what the stand-in cannot read: the connection ends.
         Finally
             If m_database IsNot Nothing Then m_database.Dispose()
             m_client.Close()
