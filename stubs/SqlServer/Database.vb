@@ -78,7 +78,6 @@ Friend Class Database
             status = 0
         Catch ex As Exception When TypeOf ex Is SqliteException OrElse TypeOf ex Is ArgumentException
             status = If(TypeOf ex Is SqliteException, CInt(CType(ex, SqliteException).ErrorCode), 1)
-            If status = 0 Then status = 1
             For Each p As TdsParameter In parameters.Where(Function(o) o.IsOutput AndAlso o.Name.Equals("@ErrorMsg", StringComparison.OrdinalIgnoreCase))
                 p.Value = ex.Message
             Next
@@ -119,16 +118,13 @@ Friend Class Database
             Dim row(count - 1) As Object
             For i As Integer = 0 To count - 1
                 row(i) = reader.GetValue(i)
-                If TypeOf row(i) Is DBNull Then Continue For
-                If types(i) Is Nothing Then types(i) = TdsType.FromValue(row(i))
-                types(i).Fit(row(i))
+                If Not TypeOf row(i) Is DBNull Then types(i).Fit(row(i))
             Next
             rows.Add(row)
         End While
         w.Byte(&H81)
         w.UInt16(count)
         For i As Integer = 0 To count - 1
-            If types(i) Is Nothing Then types(i) = New TdsType(TdsType.NVarChar, 8000)
             w.Int32(0)
             w.UInt16(1)
             types(i).WriteInfo(w)

@@ -88,7 +88,7 @@ Friend Class TdsType
         Me.Length = length
     End Sub
 
-    ''' <summary>The type of a stored column, from its declared SQL type; Nothing when it has none.</summary>
+    ''' <summary>The type of a stored column, from its declared SQL type in the schema; text otherwise.</summary>
     Public Shared Function FromDeclared(ByVal declared As String) As TdsType
         Dim name As String = If(declared, "").Trim().ToLowerInvariant()
         Dim sizes As String() = {}
@@ -98,35 +98,20 @@ Friend Class TdsType
             name = name.Substring(0, open).Trim()
         End If
         Select Case name
-            Case "tinyint" : Return New TdsType(IntN, 1)
             Case "smallint" : Return New TdsType(IntN, 2)
             Case "int" : Return New TdsType(IntN, 4)
-            Case "bigint", "integer" : Return New TdsType(IntN, 8)
             Case "bit" : Return New TdsType(BitN, 1)
             Case "real" : Return New TdsType(FloatN, 4)
-            Case "float", "double" : Return New TdsType(FloatN, 8)
-            Case "datetime", "smalldatetime", "date" : Return New TdsType(DateTimeN, 8)
-            Case "decimal", "numeric", "money", "smallmoney"
+            Case "float" : Return New TdsType(FloatN, 8)
+            Case "datetime" : Return New TdsType(DateTimeN, 8)
+            Case "decimal"
                 Dim type As New TdsType(DecimalN, 17)
-                If name.EndsWith("money") Then type.Scale = 4
                 If sizes.Length > 0 Then type.Precision = CByte(sizes(0))
                 If sizes.Length > 1 Then type.Scale = CByte(sizes(1))
                 Return type
-            Case "binary", "varbinary", "image", "blob", "timestamp", "rowversion" : Return New TdsType(VarBinary, 8000)
-            Case "" : Return Nothing
+            Case "binary", "varbinary" : Return New TdsType(VarBinary, 8000)
             Case Else : Return New TdsType(NVarChar, 8000)
         End Select
-    End Function
-
-    ''' <summary>The type to send a value of this .NET type as.</summary>
-    Public Shared Function FromValue(ByVal value As Object) As TdsType
-        If TypeOf value Is Long OrElse TypeOf value Is Integer OrElse TypeOf value Is Short OrElse TypeOf value Is Byte Then Return New TdsType(IntN, 8)
-        If TypeOf value Is Boolean Then Return New TdsType(BitN, 1)
-        If TypeOf value Is Double OrElse TypeOf value Is Single Then Return New TdsType(FloatN, 8)
-        If TypeOf value Is Decimal Then Return New TdsType(DecimalN, 17) With {.Precision = 38, .Scale = CByte(Decimal.GetBits(CDec(value))(3) >> 16 And &HFF)}
-        If TypeOf value Is DateTime Then Return New TdsType(DateTimeN, 8)
-        If TypeOf value Is Byte() Then Return New TdsType(VarBinary, 8000)
-        Return New TdsType(NVarChar, 8000)
     End Function
 
     ''' <summary>Widens a string or binary type to its max form when a value does not fit.</summary>
@@ -244,9 +229,8 @@ Friend Class TdsReader
     Private ReadOnly m_data As Byte()
     Private m_position As Integer
 
-    Public Sub New(ByVal data As Byte(), ByVal position As Integer)
+    Public Sub New(ByVal data As Byte())
         m_data = data
-        m_position = position
     End Sub
 
     Public ReadOnly Property AtEnd As Boolean

@@ -187,7 +187,7 @@ Friend Class TdsSession
     End Sub
 
     Private Function RunBatch(ByVal message As Byte()) As TdsWriter
-        Dim reader As New TdsReader(message, 0)
+        Dim reader As New TdsReader(message)
         reader.SkipHeaders()
         Dim w As New TdsWriter
         m_database.Execute(reader.RemainingText(), New List(Of TdsParameter), w, &HFD)
@@ -195,7 +195,7 @@ Friend Class TdsSession
     End Function
 
     Private Function RunRpc(ByVal message As Byte()) As TdsWriter
-        Dim reader As New TdsReader(message, 0)
+        Dim reader As New TdsReader(message)
         reader.SkipHeaders()
         Dim nameLength As Integer = reader.UInt16()
         Dim name As String
