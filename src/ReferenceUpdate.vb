@@ -186,6 +186,7 @@ Public Class ReferenceUpdate
             rut = hsRefTables(tableName)
             If Not rut Is Nothing Then manifestTables.Add(rut)
         End While
+        srManifest.Close()
 
         'Set Up Conenection
         Try
@@ -218,6 +219,10 @@ Public Class ReferenceUpdate
                 ' The shared Deletes and Errors lists are passed in, so every table adds to the
                 ' same two lists.
                 rut.UpdateTable(C1ZipFile, Deletes, Errors)
+            Catch
+                ' A table that throws ends the import, so the connection is closed first.
+                cnn.Close()
+                Throw
             Finally
                 RemoveHandler rut.DataStart, AddressOf rut_DataStart
                 RemoveHandler rut.DataEnd, AddressOf rut_DataEnd
@@ -491,15 +496,15 @@ Public Class ReferenceUpdate
                 End If
 
                 If File.Exists(strVersionChangedFileName) Then
-                    Dim fs As FileStream = File.OpenRead(strVersionChangedFileName)
-                    Dim maxBuf As Long = fs.Length
-                    If maxBuf > 0 Then
-                        ' ReDim takes an upper bound, so maxBuf - 1 gives exactly maxBuf bytes. An
-                        ' empty or missing file leaves the result as Nothing.
-                        ReDim arraysize(maxBuf - 1)
-                        fs.Read(arraysize, 0, maxBuf)
-                        fs.Close()
-                    End If
+                    Using fs As FileStream = File.OpenRead(strVersionChangedFileName)
+                        Dim maxBuf As Long = fs.Length
+                        If maxBuf > 0 Then
+                            ' ReDim takes an upper bound, so maxBuf - 1 gives exactly maxBuf bytes. An
+                            ' empty or missing file leaves the result as Nothing.
+                            ReDim arraysize(maxBuf - 1)
+                            fs.Read(arraysize, 0, maxBuf)
+                        End If
+                    End Using
                 End If
 
 
@@ -558,11 +563,12 @@ Public Class ReferenceUpdate
         da.SelectCommand.Parameters.Add("@LastDownload", SqlDbType.DateTime).Value = LastDownload.Date.AddHours(LastDownload.Hour).AddMinutes(LastDownload.Minute)
         Dim strError As String
         Try
-            ' A failed query is caught and only its message is kept. The DataSet then has no
-            ' table, yet its schema and data entries are still written.
+            ' A failed query is thrown on with the table's name, so the export fails instead of
+            ' writing empty schema and data entries for it.
             da.Fill(ds, table)
         Catch ex As Exception
             strError = ex.Message
+            Throw New ApplicationException("Error exporting table " & table & "." & ControlChars.NewLine & "Error: " & strError, ex)
         Finally
 
         End Try

@@ -257,7 +257,7 @@ Public MustInherit Class ReferenceUpdateTable
         Dim dataName As String = "V3_" & m_tableName & "_Data.xml"
 
         Dim sr As C1ZStreamReader
-        Dim srSchema As C1ZStreamReader
+        Dim srSchema As C1ZStreamReader = Nothing
 
         Try
             srSchema = DirectCast(m_c1ZipFile.Entries(schemaName).OpenReader, C1ZStreamReader)
@@ -265,6 +265,7 @@ Public MustInherit Class ReferenceUpdateTable
         Catch ex As Exception
             m_errorCollection.Add(New ReferenceUpdateError(Nothing, 0, "Error extracting " & m_tableName & _
                 " details from " & m_c1ZipFile.FileName & "." & vbCrLf & "Error: " & ex.Message))
+            If Not srSchema Is Nothing Then srSchema.Close()
             Exit Sub
         End Try
 
@@ -278,6 +279,8 @@ Public MustInherit Class ReferenceUpdateTable
             sr.Close()
         Catch ex As Exception
             m_errorCollection.Add(New ReferenceUpdateError(Nothing, ReferenceUpdateError.Modes.Initialisation, "Error reading Web Import file data into dataset." & vbCrLf & "Error: " & ex.Message))
+            srSchema.Close()
+            sr.Close()
             Exit Sub
         End Try
 

@@ -52,18 +52,22 @@ Public Class ExportTests
     End Sub
 
     <Fact>
-    Public Sub CutOffIsCutToTheMinuteWholeTablesIgnoreItAndMissingTablesStillGetTheirEntries()
+    Public Sub CutOffIsCutToTheMinuteWholeTablesIgnoreItAndAMissingTableFailsTheExport()
         Dim connectionString As String = NewDatabase()
         AddRows(connectionString, "Contact", m_since.AddSeconds(-46), m_since.AddSeconds(-45), m_since.AddSeconds(-1))
         AddRows(connectionString, "SeasonYear", m_since.AddYears(-5), m_since.AddDays(1))
-        Execute(connectionString, "DROP TABLE Farm")
 
         Dim zip As C1ZipFile = Export(connectionString)
 
         Assert.Equal({2, 3}, ExportedIds(zip, "Contact"))
         Assert.Equal({1, 2}, ExportedIds(zip, "SeasonYear"))
-        Assert.Empty(ExportedIds(zip, "Farm"))
-        Assert.Equal(77, zip.Entries.Count)
+
+        Dim exported As Byte() = File.ReadAllBytes(ArchivePath)
+        Execute(connectionString, "DROP TABLE Farm")
+        Dim failure As ApplicationException = Assert.Throws(Of ApplicationException)(
+            Function() New ReferenceUpdate.ReferenceUpdate().GenerateDataForCentralDB(connectionString, m_since))
+        Assert.Contains("Farm", failure.Message)
+        Assert.Equal(exported, File.ReadAllBytes(ArchivePath))
     End Sub
 
 End Class
