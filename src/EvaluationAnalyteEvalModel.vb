@@ -60,7 +60,7 @@ Public Class EvaluationAnalyteEvalModel
 		AnalyteStatusIDParameter.Value = dr.Item("AnalyteStatusID")
 		ApplyAmountParameter.Value = dr.Item("ApplyAmount")
 		CommentsParameter.Value = dr.Item("Comments")
-		updateVerParameter.Value = dr.Item("UpdateVer")
+		UpdateVerParameter.Value = dr.Item("UpdateVer")
 
 		Dim rowsAffected As Integer
 		Try

@@ -44,7 +44,7 @@ Public Class FPD_ComponentRounding
         o_updatever.Value = dr.Item("UpdateVer")
 
         Try
-            Dim iRec = sqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, sp, oParams)
+            Dim iRec = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, sp, oParams)
 
             ' A nonzero return code means the procedure refused the change, and its message is
             ' kept. A successful call leaves any earlier m_lastError in place.
@@ -80,7 +80,7 @@ Public Class FPD_ComponentRounding
 
 
         Try
-            Dim iRec = sqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, sp, oParams)
+            Dim iRec = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, sp, oParams)
 
             If o_returnvalue.Value <> 0 Then
                 m_lastError = o_errormsg.Value

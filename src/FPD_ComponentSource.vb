@@ -44,7 +44,7 @@ Public Class FPD_ComponentSource
         o_updatever.Value = dr.Item("UpdateVer")
 
         Try
-            Dim iRec = sqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, sp, oParams)
+            Dim iRec = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, sp, oParams)
 
             If o_returnvalue.Value <> 0 Then
                 m_lastError = o_errormsg.Value
@@ -82,7 +82,7 @@ Public Class FPD_ComponentSource
 
 
         Try
-            Dim iRec = sqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, sp, oParams)
+            Dim iRec = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, sp, oParams)
 
             If o_returnvalue.Value <> 0 Then
                 m_lastError = o_errormsg.Value

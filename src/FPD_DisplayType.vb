@@ -36,7 +36,7 @@ Public Class FPD_DisplayType
         o_updatever.Value = dr.Item("UpdateVer")
 
         Try
-            Dim iRec = sqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, sp, oParams)
+            Dim iRec = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, sp, oParams)
 
             If o_returnvalue.Value <> 0 Then
                 m_lastError = o_errormsg.Value
@@ -74,7 +74,7 @@ Public Class FPD_DisplayType
 
 
         Try
-            Dim iRec = sqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, sp, oParams)
+            Dim iRec = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, sp, oParams)
 
             ' A failure reported by return code keeps the procedure's own @ErrorMsg text. Only
             ' thrown exceptions get the procedure name prefixed.

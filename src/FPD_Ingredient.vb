@@ -53,7 +53,7 @@ Public Class FPD_Ingredient
         o_updatever.Value = dr.Item("UpdateVer")
 
         Try
-            Dim iRec = sqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, sp, oParams)
+            Dim iRec = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, sp, oParams)
 
             ' A nonzero return code marks failure. @ErrorMsg holds at most 255 characters of
             ' the procedure's message.
@@ -93,7 +93,7 @@ Public Class FPD_Ingredient
 
 
         Try
-            Dim iRec = sqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, sp, oParams)
+            Dim iRec = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, sp, oParams)
 
             If o_returnvalue.Value <> 0 Then
                 m_lastError = o_errormsg.Value

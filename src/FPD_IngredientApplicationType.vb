@@ -42,7 +42,7 @@ Public Class FPD_IngredientApplicationType
         o_updatever.Value = dr.Item("UpdateVer")
 
         Try
-            Dim iRec = sqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, sp, oParams)
+            Dim iRec = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, sp, oParams)
 
             ' Only a zero return code counts as success. Any other value returns False with
             ' the procedure's @ErrorMsg.
@@ -81,7 +81,7 @@ Public Class FPD_IngredientApplicationType
 
 
         Try
-            Dim iRec = sqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, sp, oParams)
+            Dim iRec = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, sp, oParams)
 
             If o_returnvalue.Value <> 0 Then
                 m_lastError = o_errormsg.Value

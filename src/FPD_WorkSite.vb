@@ -8,7 +8,7 @@ Imports System.Data.SqlClient
 ''' reason in m_lastError.
 ''' </summary>
 Public Class FPD_WorkSite
-    Inherits ReferenceUpDateTable
+    Inherits ReferenceUpdateTable
 
     Public Sub New()
         m_tableName = "FPD_WorkSite"

@@ -8,7 +8,7 @@ Imports System.Data.SqlClient
 ''' procedures. Failures return False with the reason in m_lastError.
 ''' </summary>
 Public Class FPD_WorkSiteIngredient
-    Inherits ReferenceUpDateTable
+    Inherits ReferenceUpdateTable
 
     Public Sub New()
         m_tableName = "FPD_WorkSiteIngredient"

@@ -8,7 +8,7 @@ Imports System.Data.SqlClient
 ''' and RD_ Link_NutrientBalance procedures.
 ''' </summary>
 Public Class Link_NutrientBalance
-    Inherits ReferenceUpDateTable
+    Inherits ReferenceUpdateTable
 
     Public Sub New()
         m_tableName = "Link_NutrientBalance"

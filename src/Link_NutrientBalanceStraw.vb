@@ -8,7 +8,7 @@ Imports System.Data.SqlClient
 ''' through the RA_, RU_ and RD_ Link_NutrientBalanceStraw procedures.
 ''' </summary>
 Public Class Link_NutrientBalanceStraw
-    Inherits ReferenceUpDateTable
+    Inherits ReferenceUpdateTable
 
     Public Sub New()
         m_tableName = "Link_NutrientBalanceStraw"

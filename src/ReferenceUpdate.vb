@@ -1,5 +1,5 @@
 Imports C1.C1Zip
-Imports System.Data.Sqlclient
+Imports System.Data.SqlClient
 Imports System.IO
 
 
@@ -20,7 +20,7 @@ Public Class ReferenceUpdate
     ''' deletes last. Errors are returned instead of thrown for a manifest or connection failure,
     ''' and a table that throws is not caught here.
     ''' </summary>
-    Public Function UpdateTable(ByVal C1ZipFile As C1Zipfile, ByVal ConnectionString As String) As ArrayList
+    Public Function UpdateTable(ByVal C1ZipFile As C1ZipFile, ByVal ConnectionString As String) As ArrayList
         'Store a list of each table object according to it's entry in the manifest file so only thise tables are processed
         'Any errors are transfered over in a list of ReferenceUpdateErrors
         Dim hsRefTables As Hashtable
@@ -371,7 +371,7 @@ Public Class ReferenceUpdate
         cnn = New SqlConnection(ConnectionString)
 
         'Form a memory stream
-        zf = New C1Zipfile
+        zf = New C1ZipFile
 
         strFileForCentralDB = "CentralDB" & ".zip"
 
@@ -447,7 +447,7 @@ Public Class ReferenceUpdate
                     ' actually written to disk.
                     zf.Close()
 
-                    zf = New C1Zipfile
+                    zf = New C1ZipFile
                     zf.Open(strTempSync)
 
                     fileCount = zf.Entries.Count()

@@ -99,7 +99,7 @@ Public MustInherit Class ReferenceUpdateTable
             Return m_cnn
         End Get
         Set(ByVal Value As SqlConnection)
-            m_cnn = value
+            m_cnn = Value
         End Set
     End Property
 
