@@ -14,7 +14,7 @@ Public Class EnterpriseRegion
 
 	Public Overrides Function updateItem(ByVal isAdd As Boolean, ByVal dr As System.Data.DataRow) As Boolean
 
-		Dim spParameter As System.Data.SqlClient.SqlParameter
+		Dim enterpriseIDParameter As System.Data.SqlClient.SqlParameter
 		Dim spParameters As System.Data.SqlClient.SqlParameter()
 		Dim spName As String
 		Dim rowsAffected As Integer
@@ -31,7 +31,7 @@ Public Class EnterpriseRegion
 		End If
 
         rowIDParameter = New System.Data.SqlClient.SqlParameter("@EnterpriseRegionID", SqlDbType.Int)
-        spParameter = New System.Data.SqlClient.SqlParameter("@EnterpriseID", SqlDbType.Int) 
+        enterpriseIDParameter = New System.Data.SqlClient.SqlParameter("@EnterpriseID", SqlDbType.Int) 
         Dim RegionIDParameter As New System.Data.SqlClient.SqlParameter("@RegionID", SqlDbType.Int) 
 
         Dim updateVerParameter As New System.Data.SqlClient.SqlParameter("@UpdateVer", SqlDbType.Timestamp)
@@ -41,14 +41,14 @@ Public Class EnterpriseRegion
 		errorParameter.Direction = ParameterDirection.Output
 		retvalParameter.Direction = ParameterDirection.ReturnValue
 
-        spParameters = New SqlClient.SqlParameter() {rowIDParameter, spParameter, RegionIDParameter, updateVerParameter, _
+        spParameters = New SqlClient.SqlParameter() {rowIDParameter, enterpriseIDParameter, RegionIDParameter, updateVerParameter, _
             errorParameter, retvalParameter}
 
         'Populate parameters
             rowIDParameter.Value = dr("EnterpriseRegionID")
             ' These column reads sit outside the Try, so a missing column throws to the caller
             ' instead of setting m_lastError.
-            SpParameter.Value = dr.Item("EnterpriseID")
+            enterpriseIDParameter.Value = dr.Item("EnterpriseID")
             RegionIDParameter.Value = dr.Item("RegionID")
 
         ' UpdateVer is the row's rowversion value, sent back unchanged. A DBNull here goes to the

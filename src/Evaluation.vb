@@ -16,7 +16,7 @@ Public Class Evaluation
 	''' </summary>
 	Public Overrides Function updateItem(ByVal isAdd As Boolean, ByVal dr As System.Data.DataRow) As Boolean
 
-		Dim spParameter As System.Data.SqlClient.SqlParameter
+		Dim evaluationRefParameter As System.Data.SqlClient.SqlParameter
 		Dim spParameters As System.Data.SqlClient.SqlParameter()
 		Dim spName As String
 		Dim rowsAffected As Integer
@@ -33,23 +33,22 @@ Public Class Evaluation
 		rowIDParameter = New System.Data.SqlClient.SqlParameter("@EvaluationID", System.Data.SqlDbType.Int)
 		' EvaluationRef, EvaluationName and TypicalYield are VarChar of 15, 80 and 50. Longer
 		' strings are cut to these sizes when sent.
-		spParameter = New System.Data.SqlClient.SqlParameter("@EvaluationRef", System.Data.SqlDbType.VarChar, 15)
-		' reference_ID carries @EvaluationName, not an ID.
-		Dim reference_ID As New System.Data.SqlClient.SqlParameter("@EvaluationName", System.Data.SqlDbType.VarChar, 80)
+		evaluationRefParameter = New System.Data.SqlClient.SqlParameter("@EvaluationRef", System.Data.SqlDbType.VarChar, 15)
+		Dim evaluationNameParameter As New System.Data.SqlClient.SqlParameter("@EvaluationName", System.Data.SqlDbType.VarChar, 80)
 		Dim cropIDParameter As New System.Data.SqlClient.SqlParameter("@CropID", System.Data.SqlDbType.Int) 'CropID
 		Dim sampleTypeIDParameter As New System.Data.SqlClient.SqlParameter("@SampleTypeID", System.Data.SqlDbType.Int) 'SampleTypeID
-		Dim reference_Date_Last_update As New System.Data.SqlClient.SqlParameter("@DateLastUpdate", System.Data.SqlDbType.DateTime)
+		Dim dateLastUpdateParameter As New System.Data.SqlClient.SqlParameter("@DateLastUpdate", System.Data.SqlDbType.DateTime)
 		Dim maintainedByUserIDParameter As New System.Data.SqlClient.SqlParameter("@MaintainedByUserID", System.Data.SqlDbType.Int)
 		Dim activeParameter As New System.Data.SqlClient.SqlParameter("@Active", System.Data.SqlDbType.Bit)
 		Dim typicalYieldParameter As New System.Data.SqlClient.SqlParameter("@TypicalYield", System.Data.SqlDbType.VarChar, 50)
 		' Text has no set size, so ReferenceDetails is sent whole.
-		Dim reference_Details As New System.Data.SqlClient.SqlParameter("@ReferenceDetails", System.Data.SqlDbType.Text)
+		Dim referenceDetailsParameter As New System.Data.SqlClient.SqlParameter("@ReferenceDetails", System.Data.SqlDbType.Text)
 
 		' This is the row's rowversion as last read. It is passed back as-is for both add and
 		' update.
 		Dim updateVerParameter As New System.Data.SqlClient.SqlParameter("@UpdateVer", System.Data.SqlDbType.Timestamp)
-		Dim is_development As New System.Data.SqlClient.SqlParameter("@IsDevelopment", System.Data.SqlDbType.Bit)
-		Dim is_template As New System.Data.SqlClient.SqlParameter("@IsTemplate", System.Data.SqlDbType.Bit)
+		Dim isDevelopmentParameter As New System.Data.SqlClient.SqlParameter("@IsDevelopment", System.Data.SqlDbType.Bit)
+		Dim isTemplateParameter As New System.Data.SqlClient.SqlParameter("@IsTemplate", System.Data.SqlDbType.Bit)
 		errorParameter = New System.Data.SqlClient.SqlParameter("@ErrorMsg", System.Data.SqlDbType.VarChar, 255)
 		retvalParameter = New System.Data.SqlClient.SqlParameter("RETURN_VALUE", System.Data.SqlDbType.Int)
 
@@ -58,26 +57,26 @@ Public Class Evaluation
 
 		' A stored procedure call binds parameters by name, so this order need not match the
 		' procedure's declaration.
-		spParameters = New System.Data.SqlClient.SqlParameter() {rowIDParameter, spParameter, reference_ID, cropIDParameter, _
-			sampleTypeIDParameter, reference_Date_Last_update, maintainedByUserIDParameter, activeParameter, typicalYieldParameter, _
-			reference_Details, updateVerParameter, is_development, is_template, errorParameter, retvalParameter}
+		spParameters = New System.Data.SqlClient.SqlParameter() {rowIDParameter, evaluationRefParameter, evaluationNameParameter, cropIDParameter, _
+			sampleTypeIDParameter, dateLastUpdateParameter, maintainedByUserIDParameter, activeParameter, typicalYieldParameter, _
+			referenceDetailsParameter, updateVerParameter, isDevelopmentParameter, isTemplateParameter, errorParameter, retvalParameter}
 
 		'Populate parameters
 		rowIDParameter.Value = dr.Item("EvaluationID")
 		' The reads run before the Try, so a missing column raises an exception to the caller
 		' rather than a recorded error.
-		SpParameter.Value = dr.Item("EvaluationRef")
-		Reference_ID.Value = dr.Item("EvaluationName")
-		CropIDParameter.Value = dr.Item("CropID") 'CropID
-		SampleTypeIDparameter.Value = dr.Item("SampleTypeID") 'SampleTypeID
-		Reference_Date_Last_update.Value = dr.Item("DateLastUpdate")
+		evaluationRefParameter.Value = dr.Item("EvaluationRef")
+		evaluationNameParameter.Value = dr.Item("EvaluationName")
+		cropIDParameter.Value = dr.Item("CropID") 'CropID
+		sampleTypeIDParameter.Value = dr.Item("SampleTypeID") 'SampleTypeID
+		dateLastUpdateParameter.Value = dr.Item("DateLastUpdate")
 		maintainedByUserIDParameter.Value = dr.Item("MaintainedByUserID")
 		activeParameter.Value = dr.Item("Active")
 		typicalYieldParameter.Value = dr.Item("TypicalYield")
-		reference_Details.Value = dr.Item("ReferenceDetails")
+		referenceDetailsParameter.Value = dr.Item("ReferenceDetails")
 		updateVerParameter.Value = dr.Item("UpdateVer")
-		is_development.Value = dr.Item("IsDevelopment")
-		is_template.Value = dr.Item("IsTemplate")
+		isDevelopmentParameter.Value = dr.Item("IsDevelopment")
+		isTemplateParameter.Value = dr.Item("IsTemplate")
 
 		Try
 			rowsAffected = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, spName, spParameters)
