@@ -18,11 +18,11 @@ Public Class CropLocationNEfficency
     ''' and UpdateVer are sent for both.
     ''' </summary>
     Public Overrides Function updateItem(ByVal isAdd As Boolean, ByVal dr As System.Data.DataRow) As Boolean
-        Dim opCode As String
+        Dim spName As String
         If isAdd Then
-            opCode = "RA_CropLocationNEfficency"
+            spName = "RA_CropLocationNEfficency"
         Else
-            opCode = "RU_CropLocationNEfficency"
+            spName = "RU_CropLocationNEfficency"
         End If
 
         Dim p_CropLocationNEfficencyID As New SqlParameter("@CropLocationNEfficencyID", SqlDbType.Int)
@@ -49,9 +49,9 @@ Public Class CropLocationNEfficency
         p_NFertUseEfficency.Value = dr("NFertUseEfficency")
         p_UpdateVer.Value = dr("UpdateVer")
 
-        Dim val As Integer
+        Dim rowsAffected As Integer
         Try
-            val = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, opCode, params)
+            rowsAffected = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, spName, params)
 
             ' A nonzero return code means failure, and the procedure's @ErrorMsg becomes the
             ' reported reason.
@@ -60,7 +60,7 @@ Public Class CropLocationNEfficency
                 Return False
             End If
         Catch ex As Exception
-            m_lastError = "Error executing Stored Procedure '" & opCode & "' - " & ex.Message
+            m_lastError = "Error executing Stored Procedure '" & spName & "' - " & ex.Message
             Return False
         End Try
 
@@ -78,18 +78,18 @@ Public Class CropLocationNEfficency
         Dim params() As SqlParameter = New SqlParameter() {paramID, p_errorMsg, p_retval}
 
         paramID.Value = ID
-        Dim opCode As String = "RD_CropLocationNEfficency"
+        Dim spName As String = "RD_CropLocationNEfficency"
 
-        Dim val As Integer
+        Dim rowsAffected As Integer
         Try
-            val = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, opCode, params)
+            rowsAffected = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, spName, params)
 
             If p_retval.Value <> 0 Then
                 m_lastError = p_errorMsg.Value
                 Return False
             End If
         Catch ex As Exception
-            m_lastError = "Error executing Stored Procedure '" & opCode & "' - " & ex.Message
+            m_lastError = "Error executing Stored Procedure '" & spName & "' - " & ex.Message
             Return False
         End Try
 

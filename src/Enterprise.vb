@@ -13,11 +13,11 @@ Public Class Enterprise
     End Sub
 
     Public Overrides Function updateItem(ByVal isAdd As Boolean, ByVal dr As System.Data.DataRow) As Boolean
-        Dim opCode As String
+        Dim spName As String
         If isAdd Then
-            opCode = "RA_Enterprise"
+            spName = "RA_Enterprise"
         Else
-            opCode = "RU_Enterprise"
+            spName = "RU_Enterprise"
         End If
 
         Dim paramID As New SqlParameter("@EnterpriseID", SqlDbType.Int)
@@ -42,16 +42,16 @@ Public Class Enterprise
         p_ProductName.Value = dr("ProductName")
         p_UpdateVer.Value = dr("UpdateVer")
 
-        Dim val As Integer
+        Dim rowsAffected As Integer
         Try
-            val = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, opCode, params)
+            rowsAffected = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, spName, params)
 
             If p_retval.Value <> 0 Then
                 m_lastError = p_errorMsg.Value
                 Return False
             End If
         Catch ex As Exception
-            m_lastError = "Error executing Stored Procedure '" & opCode & "' - " & ex.Message
+            m_lastError = "Error executing Stored Procedure '" & spName & "' - " & ex.Message
             Return False
         End Try
 
@@ -72,11 +72,11 @@ Public Class Enterprise
         Dim params() As SqlParameter = New SqlParameter() {paramID, p_errorMsg, p_retval}
 
         paramID.Value = ID
-        Dim opCode As String = "RD_Enterprise"
+        Dim spName As String = "RD_Enterprise"
 
-        Dim val As Integer
+        Dim rowsAffected As Integer
         Try
-            val = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, opCode, params)
+            rowsAffected = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, spName, params)
 
             ' The rows-affected count is not checked. Only the return code decides success.
             If p_retval.Value <> 0 Then
@@ -84,7 +84,7 @@ Public Class Enterprise
                 Return False
             End If
         Catch ex As Exception
-            m_lastError = "Error executing Stored Procedure '" & opCode & "' - " & ex.Message
+            m_lastError = "Error executing Stored Procedure '" & spName & "' - " & ex.Message
             Return False
         End Try
 

@@ -14,11 +14,11 @@ Public Class EnterpriseAnalyte
     End Sub
 
     Public Overrides Function updateItem(ByVal isAdd As Boolean, ByVal dr As System.Data.DataRow) As Boolean
-        Dim opCode As String
+        Dim spName As String
         If isAdd Then
-            opCode = "RA_EnterpriseAnalyte"
+            spName = "RA_EnterpriseAnalyte"
         Else
-            opCode = "RU_EnterpriseAnalyte"
+            spName = "RU_EnterpriseAnalyte"
         End If
 
         Dim paramID As New SqlParameter("@EnterpriseAnalyteID", SqlDbType.Int)
@@ -49,9 +49,9 @@ Public Class EnterpriseAnalyte
         paramAssociatedAnalyteID.Value = dr("AssociatedAnalyteID")
         paramAssociatedGraphDescription.Value = dr("AssociatedGraphDescription")
 
-        Dim val As Integer
+        Dim rowsAffected As Integer
         Try
-            val = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, opCode, params)
+            rowsAffected = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, spName, params)
 
             ' The return code is read after execution. The ErrorMsg output is only used when the
             ' code is nonzero.
@@ -60,7 +60,7 @@ Public Class EnterpriseAnalyte
                 Return False
             End If
         Catch ex As Exception
-            m_lastError = "Error executing Stored Procedure '" & opCode & "' - " & ex.Message
+            m_lastError = "Error executing Stored Procedure '" & spName & "' - " & ex.Message
             Return False
         End Try
 
@@ -78,18 +78,18 @@ Public Class EnterpriseAnalyte
         Dim params() As SqlParameter = New SqlParameter() {paramID, p_errorMsg, p_retval}
 
         paramID.Value = ID
-        Dim opCode As String = "RD_EnterpriseAnalyte"
+        Dim spName As String = "RD_EnterpriseAnalyte"
 
-        Dim val As Integer
+        Dim rowsAffected As Integer
         Try
-            val = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, opCode, params)
+            rowsAffected = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, spName, params)
 
             If p_retval.Value <> 0 Then
                 m_lastError = p_errorMsg.Value
                 Return False
             End If
         Catch ex As Exception
-            m_lastError = "Error executing Stored Procedure '" & opCode & "' - " & ex.Message
+            m_lastError = "Error executing Stored Procedure '" & spName & "' - " & ex.Message
             Return False
         End Try
 

@@ -18,11 +18,11 @@ Public Class FPD_WorkSite
 
     Public Overrides Function updateItem(ByVal isAdd As Boolean, ByVal dr As DataRow) As Boolean
 
-        Dim cmdTable As String
+        Dim spName As String
         If isAdd Then
-            cmdTable = "RA_FPD_WorkSite"
+            spName = "RA_FPD_WorkSite"
         Else
-            cmdTable = "RU_FPD_WorkSite"
+            spName = "RU_FPD_WorkSite"
         End If
         Dim pFPDWorkSiteID As SqlParameter = New SqlParameter("@FPDWorkSiteID", SqlDbType.Int)
         Dim pEnterpriseID As SqlParameter = New SqlParameter("@EnterpriseID", SqlDbType.Int)
@@ -51,7 +51,7 @@ Public Class FPD_WorkSite
         Dim rowsAffected As Integer
 
         Try
-            rowsAffected = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, cmdTable, args)
+            rowsAffected = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, spName, args)
             ' A nonzero return code is the procedure's failure signal. @ErrorMsg, up to 255
             ' characters, holds the reason.
             If (pRet.Value <> 0) Then
@@ -60,7 +60,7 @@ Public Class FPD_WorkSite
             End If
             Return True
         Catch ex As Exception
-            m_lastError = "Error executing Stored Procedure '" & cmdTable & "' - " & ex.Message
+            m_lastError = "Error executing Stored Procedure '" & spName & "' - " & ex.Message
             Return False
         End Try
 
@@ -83,19 +83,19 @@ Public Class FPD_WorkSite
 
         pFPDWorkSiteID.Value = ID
 
-        Dim cmdTable As String = "RD_FPD_WorkSite"
+        Dim spName As String = "RD_FPD_WorkSite"
 
         Dim rowsAffected As Integer
 
         Try
-            rowsAffected = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, cmdTable, args)
+            rowsAffected = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, spName, args)
             If (pRet.Value <> 0) Then
                 m_lastError = pErrorMsg.Value
                 Return False
             End If
             Return True
         Catch ex As Exception
-            m_lastError = "Error executing Stored Procedure '" & cmdTable & "' - " & ex.Message
+            m_lastError = "Error executing Stored Procedure '" & spName & "' - " & ex.Message
             Return False
         End Try
 

@@ -18,13 +18,13 @@ Public Class FPD_WorkSiteIngredient
 
     Public Overrides Function updateItem(ByVal isAdd As Boolean, ByVal dr As DataRow) As Boolean
 
-        Dim cmdTable As String
+        Dim spName As String
         ' Add and update share one parameter set, including the key. Only the procedure name
         ' changes.
         If isAdd Then
-            cmdTable = "RA_FPD_WorkSiteIngredient"
+            spName = "RA_FPD_WorkSiteIngredient"
         Else
-            cmdTable = "RU_FPD_WorkSiteIngredient"
+            spName = "RU_FPD_WorkSiteIngredient"
         End If
         Dim pFPDWorkSiteIngredientID As SqlParameter = New SqlParameter("@FPDWorkSiteIngredientID", SqlDbType.Int)
         Dim pFPDWorkSiteID As SqlParameter = New SqlParameter("@FPDWorkSiteID", SqlDbType.Int)
@@ -50,7 +50,7 @@ Public Class FPD_WorkSiteIngredient
         Dim rowsAffected As Integer
 
         Try
-            rowsAffected = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, cmdTable, args)
+            rowsAffected = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, spName, args)
             ' Only the return code decides success. @ErrorMsg is read only when that code is
             ' nonzero.
             If (pRet.Value <> 0) Then
@@ -61,7 +61,7 @@ Public Class FPD_WorkSiteIngredient
         Catch ex As Exception
             ' Connection and SQL errors are caught and prefixed with the procedure name so their
             ' source is visible.
-            m_lastError = "Error executing Stored Procedure '" & cmdTable & "' - " & ex.Message
+            m_lastError = "Error executing Stored Procedure '" & spName & "' - " & ex.Message
             Return False
         End Try
 
@@ -80,19 +80,19 @@ Public Class FPD_WorkSiteIngredient
 
         pFPDWorkSiteIngredientID.Value = ID
 
-        Dim cmdTable As String = "RD_FPD_WorkSiteIngredient"
+        Dim spName As String = "RD_FPD_WorkSiteIngredient"
 
         Dim rowsAffected As Integer
 
         Try
-            rowsAffected = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, cmdTable, args)
+            rowsAffected = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, spName, args)
             If (pRet.Value <> 0) Then
                 m_lastError = pErrorMsg.Value
                 Return False
             End If
             Return True
         Catch ex As Exception
-            m_lastError = "Error executing Stored Procedure '" & cmdTable & "' - " & ex.Message
+            m_lastError = "Error executing Stored Procedure '" & spName & "' - " & ex.Message
             Return False
         End Try
 

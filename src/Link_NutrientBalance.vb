@@ -18,11 +18,11 @@ Public Class Link_NutrientBalance
 
     Public Overrides Function updateItem(ByVal isAdd As Boolean, ByVal dr As DataRow) As Boolean
 
-        Dim cmdTable As String
+        Dim spName As String
         If isAdd Then
-            cmdTable = "RA_Link_NutrientBalance"
+            spName = "RA_Link_NutrientBalance"
         Else
-            cmdTable = "RU_Link_NutrientBalance"
+            spName = "RU_Link_NutrientBalance"
         End If
         Dim pLink_NutrientBalanceID As SqlParameter = New SqlParameter("@Link_NutrientBalanceID", SqlDbType.Int)
         Dim pSpecies As SqlParameter = New SqlParameter("@Species", SqlDbType.VarChar, 50)
@@ -79,7 +79,7 @@ Public Class Link_NutrientBalance
         Dim rowsAffected As Integer
 
         Try
-            rowsAffected = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, cmdTable, args)
+            rowsAffected = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, spName, args)
             ' A nonzero return code means the procedure refused the change, and its @ErrorMsg
             ' becomes m_lastError.
             If (pRet.Value <> 0) Then
@@ -90,7 +90,7 @@ Public Class Link_NutrientBalance
         Catch ex As Exception
             ' Exceptions become False with the procedure name prefixed, so callers must check the
             ' result rather than expect a throw.
-            m_lastError = "Error executing Stored Procedure '" & cmdTable & "' - " & ex.Message
+            m_lastError = "Error executing Stored Procedure '" & spName & "' - " & ex.Message
             Return False
         End Try
 
@@ -112,19 +112,19 @@ Public Class Link_NutrientBalance
 
         pLink_NutrientBalanceID.Value = ID
 
-        Dim cmdTable As String = "RD_Link_NutrientBalance"
+        Dim spName As String = "RD_Link_NutrientBalance"
 
         Dim rowsAffected As Integer
 
         Try
-            rowsAffected = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, cmdTable, args)
+            rowsAffected = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, spName, args)
             If (pRet.Value <> 0) Then
                 m_lastError = pErrorMsg.Value
                 Return False
             End If
             Return True
         Catch ex As Exception
-            m_lastError = "Error executing Stored Procedure '" & cmdTable & "' - " & ex.Message
+            m_lastError = "Error executing Stored Procedure '" & spName & "' - " & ex.Message
             Return False
         End Try
 

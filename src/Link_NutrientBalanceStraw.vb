@@ -18,11 +18,11 @@ Public Class Link_NutrientBalanceStraw
 
     Public Overrides Function updateItem(ByVal isAdd As Boolean, ByVal dr As DataRow) As Boolean
 
-        Dim cmdTable As String
+        Dim spName As String
         If isAdd Then
-            cmdTable = "RA_Link_NutrientBalanceStraw"
+            spName = "RA_Link_NutrientBalanceStraw"
         Else
-            cmdTable = "RU_Link_NutrientBalanceStraw"
+            spName = "RU_Link_NutrientBalanceStraw"
         End If
         ' Unlike Link_NutrientBalance, this set has no @Active parameter. The parent ID takes that
         ' slot in the count.
@@ -81,7 +81,7 @@ Public Class Link_NutrientBalanceStraw
         Dim rowsAffected As Integer
 
         Try
-            rowsAffected = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, cmdTable, args)
+            rowsAffected = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, spName, args)
             ' Only a nonzero return code marks failure. The procedure's @ErrorMsg, up to 255
             ' characters, is kept as the reason.
             If (pRet.Value <> 0) Then
@@ -92,7 +92,7 @@ Public Class Link_NutrientBalanceStraw
         Catch ex As Exception
             ' Thrown errors are turned into False with the procedure name, so the call itself
             ' passes no exception to callers.
-            m_lastError = "Error executing Stored Procedure '" & cmdTable & "' - " & ex.Message
+            m_lastError = "Error executing Stored Procedure '" & spName & "' - " & ex.Message
             Return False
         End Try
 
@@ -115,19 +115,19 @@ Public Class Link_NutrientBalanceStraw
 
         pLink_NutrientBalanceStrawID.Value = ID
 
-        Dim cmdTable As String = "RD_Link_NutrientBalanceStraw"
+        Dim spName As String = "RD_Link_NutrientBalanceStraw"
 
         Dim rowsAffected As Integer
 
         Try
-            rowsAffected = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, cmdTable, args)
+            rowsAffected = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, spName, args)
             If (pRet.Value <> 0) Then
                 m_lastError = pErrorMsg.Value
                 Return False
             End If
             Return True
         Catch ex As Exception
-            m_lastError = "Error executing Stored Procedure '" & cmdTable & "' - " & ex.Message
+            m_lastError = "Error executing Stored Procedure '" & spName & "' - " & ex.Message
             Return False
         End Try
 

@@ -14,11 +14,11 @@ Public Class RALTEVIA_GrainGrade
     End Sub
 
     Public Overrides Function updateItem(ByVal isAdd As Boolean, ByVal dr As System.Data.DataRow) As Boolean
-        Dim opCode As String
+        Dim spName As String
         If isAdd Then
-            opCode = "RA_RALTEVIA_GrainGrade"
+            spName = "RA_RALTEVIA_GrainGrade"
         Else
-            opCode = "RU_RALTEVIA_GrainGrade"
+            spName = "RU_RALTEVIA_GrainGrade"
         End If
 
         Dim p_GrainGradeID As New SqlParameter("@GrainGradeID", SqlDbType.Int)
@@ -41,9 +41,9 @@ Public Class RALTEVIA_GrainGrade
         p_Active.Value = dr("Active")
         p_UpdateVer.Value = dr("UpdateVer")
 
-        Dim val As Integer
+        Dim rowsAffected As Integer
         Try
-            val = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, opCode, params)
+            rowsAffected = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, spName, params)
 
             If p_retval.Value <> 0 Then
                 m_lastError = p_errorMsg.Value
@@ -52,7 +52,7 @@ Public Class RALTEVIA_GrainGrade
         Catch ex As Exception
             ' The procedure name is included so this failure can be told apart from the other
             ' calls.
-            m_lastError = "Error executing Stored Procedure '" & opCode & "' - " & ex.Message
+            m_lastError = "Error executing Stored Procedure '" & spName & "' - " & ex.Message
             Return False
         End Try
 
@@ -74,18 +74,18 @@ Public Class RALTEVIA_GrainGrade
         Dim params() As SqlParameter = New SqlParameter() {paramID, p_errorMsg, p_retval}
 
         paramID.Value = ID
-        Dim opCode As String = "RD_RALTEVIA_GrainGrade"
+        Dim spName As String = "RD_RALTEVIA_GrainGrade"
 
-        Dim val As Integer
+        Dim rowsAffected As Integer
         Try
-            val = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, opCode, params)
+            rowsAffected = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, spName, params)
 
             If p_retval.Value <> 0 Then
                 m_lastError = p_errorMsg.Value
                 Return False
             End If
         Catch ex As Exception
-            m_lastError = "Error executing Stored Procedure '" & opCode & "' - " & ex.Message
+            m_lastError = "Error executing Stored Procedure '" & spName & "' - " & ex.Message
             Return False
         End Try
 

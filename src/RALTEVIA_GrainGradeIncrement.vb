@@ -17,11 +17,11 @@ Public Class RALTEVIA_GrainGradeIncrement
     ''' both.
     ''' </summary>
     Public Overrides Function updateItem(ByVal isAdd As Boolean, ByVal dr As System.Data.DataRow) As Boolean
-        Dim opCode As String
+        Dim spName As String
         If isAdd Then
-            opCode = "RA_RALTEVIA_GrainGradeIncrement"
+            spName = "RA_RALTEVIA_GrainGradeIncrement"
         Else
-            opCode = "RU_RALTEVIA_GrainGradeIncrement"
+            spName = "RU_RALTEVIA_GrainGradeIncrement"
         End If
 
         Dim p_GrainGradeIncrementID As New SqlParameter("@GrainGradeIncrementID", SqlDbType.Int)
@@ -45,9 +45,9 @@ Public Class RALTEVIA_GrainGradeIncrement
         ' The Timestamp value read from the row is passed back unchanged.
         p_UpdateVer.Value = dr("UpdateVer")
 
-        Dim val As Integer
+        Dim rowsAffected As Integer
         Try
-            val = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, opCode, params)
+            rowsAffected = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, spName, params)
 
             If p_retval.Value <> 0 Then
                 m_lastError = p_errorMsg.Value
@@ -56,7 +56,7 @@ Public Class RALTEVIA_GrainGradeIncrement
         Catch ex As Exception
             ' Any exception, including a lost connection, becomes False with a message. Nothing is
             ' rethrown to the caller.
-            m_lastError = "Error executing Stored Procedure '" & opCode & "' - " & ex.Message
+            m_lastError = "Error executing Stored Procedure '" & spName & "' - " & ex.Message
             Return False
         End Try
 
@@ -74,18 +74,18 @@ Public Class RALTEVIA_GrainGradeIncrement
         Dim params() As SqlParameter = New SqlParameter() {paramID, p_errorMsg, p_retval}
 
         paramID.Value = ID
-        Dim opCode As String = "RD_RALTEVIA_GrainGradeIncrement"
+        Dim spName As String = "RD_RALTEVIA_GrainGradeIncrement"
 
-        Dim val As Integer
+        Dim rowsAffected As Integer
         Try
-            val = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, opCode, params)
+            rowsAffected = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, spName, params)
 
             If p_retval.Value <> 0 Then
                 m_lastError = p_errorMsg.Value
                 Return False
             End If
         Catch ex As Exception
-            m_lastError = "Error executing Stored Procedure '" & opCode & "' - " & ex.Message
+            m_lastError = "Error executing Stored Procedure '" & spName & "' - " & ex.Message
             Return False
         End Try
 
