@@ -236,7 +236,7 @@ Public Class ReferenceUpdate
         'Now look after the deletes
         If Deletes.Count > 0 Then
             Dim OKToContinue As Boolean
-            Dim tmParseErrors As ArrayList
+            Dim deleteErrors As ArrayList
             ' Retries the remaining deletes pass after pass so that rows blocked by others can
             ' succeed once those are gone. The loop stops when a whole pass removes nothing or the
             ' list is empty. For example, with 3 deletes where pass 1 removes 2 and pass 2 removes
@@ -244,7 +244,7 @@ Public Class ReferenceUpdate
             Do
                 ' Reset every pass, so only failures from the final pass are reported, not one
                 ' error per attempt.
-                tmParseErrors = New ArrayList
+                deleteErrors = New ArrayList
                 OKToContinue = False
                 ' Walks backwards so that RemoveAt(i) only shifts entries already visited in this
                 ' pass.
@@ -256,15 +256,15 @@ Public Class ReferenceUpdate
                         Deletes.RemoveAt(i)
                         OKToContinue = Deletes.Count > 0
                     Else
-                        tmParseErrors.Add(New ReferenceUpdateError(rud.ID, ReferenceUpdateError.Modes.Delete, rud.ReferenceUpdateTable.LastError))
+                        deleteErrors.Add(New ReferenceUpdateError(rud.ID, ReferenceUpdateError.Modes.Delete, rud.ReferenceUpdateTable.LastError))
                     End If
                     rud.ReferenceUpdateTable.cnn = Nothing
                 Next
                 'If there is no way it can delete approve one of the Deletes then get out.
             Loop While OKToContinue
-            ' tmParseErrors is always set after at least one pass, so this adds the deletes that
+            ' deleteErrors is always set after at least one pass, so this adds the deletes that
             ' still failed.
-            If Not tmParseErrors Is Nothing Then Errors.AddRange(tmParseErrors)
+            If Not deleteErrors Is Nothing Then Errors.AddRange(deleteErrors)
         End If
         'Close Connection
         If cnn.State = ConnectionState.Open Then cnn.Close()
@@ -362,11 +362,10 @@ Public Class ReferenceUpdate
         Dim strFileForCentralDB As String
         Dim cnn As System.Data.SqlClient.SqlConnection
         Dim fileName As String
-        Dim arraysize As Byte() = Nothing
+        Dim fileBytes As Byte() = Nothing
         Dim schemaFile As String
 
-        Dim lstTables As New List(Of String)
-        lstTables = getTableCollectionForAggregation()
+        Dim lstTables As List(Of String) = getTableCollectionForAggregation()
 
         cnn = New SqlConnection(ConnectionString)
 
@@ -400,8 +399,8 @@ Public Class ReferenceUpdate
                 cnn.Open()
                 Dim fileCount As Integer = 0
                 Dim retryCount As Integer = 0
-                Dim fileCorrupt As Boolean = False
-                ' Up to 3 attempts. fileCorrupt is set True once the archive has enough entries,
+                Dim archiveComplete As Boolean = False
+                ' Up to 3 attempts. archiveComplete is set True once the archive has enough entries,
                 ' and that ends the loop early.
                 Do
                     'Simply open the file and start filling up the Zip object 
@@ -410,7 +409,6 @@ Public Class ReferenceUpdate
 
                     Dim tablesCollection As String = ""
                     Dim ds As DataSet
-                    Dim strfileData As String
                     Dim strFileEntryData As C1.C1Zip.C1ZStreamWriter
 
                     ' Entry names are prefixed "V3_", and each table overwrites its own entries on
@@ -476,19 +474,19 @@ Public Class ReferenceUpdate
                         End If
 
                     Else
-                        fileCorrupt = True
+                        archiveComplete = True
                     End If
 
                     zf.Close()
 
                     retryCount = retryCount + 1
 
-                Loop While (fileCorrupt = False And retryCount < 3)
+                Loop While (archiveComplete = False And retryCount < 3)
 
                 ' Only an archive that passed the entry count replaces V03_CentralDB.zip. If no
                 ' attempt passes, the move is skipped and any V03 file already on disk is what
                 ' gets read below.
-                If fileCorrupt = True Then
+                If archiveComplete = True Then
                     File.Delete(strVersionChangedFileName)
                     If Not File.Exists(strVersionChangedFileName) Then
                         File.Move(strTempSync, strVersionChangedFileName)
@@ -501,8 +499,8 @@ Public Class ReferenceUpdate
                         If maxBuf > 0 Then
                             ' ReDim takes an upper bound, so maxBuf - 1 gives exactly maxBuf bytes. An
                             ' empty or missing file leaves the result as Nothing.
-                            ReDim arraysize(maxBuf - 1)
-                            fs.Read(arraysize, 0, maxBuf)
+                            ReDim fileBytes(maxBuf - 1)
+                            fs.Read(fileBytes, 0, maxBuf)
                         End If
                     End Using
                 End If
@@ -522,7 +520,7 @@ Public Class ReferenceUpdate
             End Try
         End If
 
-        Return arraysize
+        Return fileBytes
 
     End Function
 
@@ -561,14 +559,12 @@ Public Class ReferenceUpdate
         ' ">=" rows changed earlier in that minute are sent again. The parameter is added for both
         ' query forms, but the full-table query does not use it.
         da.SelectCommand.Parameters.Add("@LastDownload", SqlDbType.DateTime).Value = LastDownload.Date.AddHours(LastDownload.Hour).AddMinutes(LastDownload.Minute)
-        Dim strError As String
         Try
             ' A failed query is thrown on with the table's name, so the export fails instead of
             ' writing empty schema and data entries for it.
             da.Fill(ds, table)
         Catch ex As Exception
-            strError = ex.Message
-            Throw New ApplicationException("Error exporting table " & table & "." & ControlChars.NewLine & "Error: " & strError, ex)
+            Throw New ApplicationException("Error exporting table " & table & "." & ControlChars.NewLine & "Error: " & ex.Message, ex)
         Finally
 
         End Try

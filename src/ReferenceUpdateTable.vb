@@ -263,7 +263,7 @@ Public MustInherit Class ReferenceUpdateTable
             srSchema = DirectCast(m_c1ZipFile.Entries(schemaName).OpenReader, C1ZStreamReader)
             sr = DirectCast(m_c1ZipFile.Entries(dataName).OpenReader, C1ZStreamReader)
         Catch ex As Exception
-            m_errorCollection.Add(New ReferenceUpdateError(Nothing, 0, "Error extracting " & m_tableName & _
+            m_errorCollection.Add(New ReferenceUpdateError(Nothing, ReferenceUpdateError.Modes.Initialisation, "Error extracting " & m_tableName & _
                 " details from " & m_c1ZipFile.FileName & "." & vbCrLf & "Error: " & ex.Message))
             If Not srSchema Is Nothing Then srSchema.Close()
             Exit Sub
