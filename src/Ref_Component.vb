@@ -18,7 +18,7 @@ Public Class Ref_Component
     Public Overrides Function updateItem(ByVal isAdd As Boolean, ByVal dr As System.Data.DataRow) As Boolean
         Dim prmID As SqlParameter
         Dim prmNutrientID As SqlParameter
-        Dim prmName As SqlParameter
+        Dim prmDescription As SqlParameter
         Dim prmActive As SqlParameter
         Dim prmFPDComponentYN As SqlParameter
         Dim prmUnit As SqlParameter
@@ -38,8 +38,7 @@ Public Class Ref_Component
 
         prmID = New SqlParameter("@ComponentID", SqlDbType.Int)
         prmNutrientID = New SqlParameter("@NutrientID", SqlDbType.Int)
-        ' The row's Description column is sent as @Description, though the local here is prmName.
-        prmName = New SqlParameter("@Description", SqlDbType.VarChar, 50)
+        prmDescription = New SqlParameter("@Description", SqlDbType.VarChar, 50)
         prmSeqNo = New SqlParameter("@SeqNo", SqlDbType.Int)
         prmUnit = New SqlParameter("@Unit", SqlDbType.VarChar, 50)
         ' Float carries a double-precision value, so Weighting must convert to a number.
@@ -59,7 +58,7 @@ Public Class Ref_Component
         ReDim prmArr(10)
         prmArr(0) = prmID
         prmArr(1) = prmNutrientID
-        prmArr(2) = prmName
+        prmArr(2) = prmDescription
         prmArr(3) = prmSeqNo
         prmArr(4) = prmUnit
         prmArr(5) = prmWeighting
@@ -73,7 +72,7 @@ Public Class Ref_Component
         ' caller.
         prmID.Value = dr.Item("ComponentID")
         prmNutrientID.Value = dr.Item("NutrientID")
-        prmName.Value = dr.Item("Description")
+        prmDescription.Value = dr.Item("Description")
         prmSeqNo.Value = dr.Item("SeqNo")
         prmUnit.Value = dr.Item("Unit")
         prmWeighting.Value = dr.Item("Weighting")

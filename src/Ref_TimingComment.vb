@@ -18,7 +18,7 @@ Public Class Ref_TimingComment
     End Sub
 
     Public Overrides Function updateItem(ByVal isAdd As Boolean, ByVal dr As System.Data.DataRow) As Boolean
-        Dim prmAccountID As SqlParameter
+        Dim prmTimingCommentID As SqlParameter
         Dim prmAbbreviation As SqlParameter
         Dim prmTimingCommentName As SqlParameter
         Dim prmUpdateVer As SqlParameter
@@ -36,7 +36,7 @@ Public Class Ref_TimingComment
             strSPName = "RU_Ref_TimingComment"
         End If
 
-        prmAccountID = New SqlParameter("@TimingCommentID", SqlDbType.Int)
+        prmTimingCommentID = New SqlParameter("@TimingCommentID", SqlDbType.Int)
         ' With a size of 10, SqlClient sends at most 10 characters of the abbreviation and cuts
         ' off the rest.
         prmAbbreviation = New SqlParameter("@Abbreviation", SqlDbType.VarChar, 10)
@@ -49,7 +49,7 @@ Public Class Ref_TimingComment
 
         ' ReDim takes the upper bound, so 5 gives the six slots filled below.
         ReDim sqlParams(5)
-        sqlParams(0) = prmAccountID
+        sqlParams(0) = prmTimingCommentID
         sqlParams(1) = prmAbbreviation
         sqlParams(2) = prmTimingCommentName
         sqlParams(3) = prmUpdateVer
@@ -58,7 +58,7 @@ Public Class Ref_TimingComment
 
         ' These column reads sit outside the Try, so a missing column throws to the caller instead
         ' of being stored in m_lastError.
-        prmAccountID.Value = dr("TimingCommentID")
+        prmTimingCommentID.Value = dr("TimingCommentID")
         prmAbbreviation.Value = dr("Abbreviation")
         prmTimingCommentName.Value = dr("TimingCommentName")
         prmUpdateVer.Value = dr("UpdateVer")

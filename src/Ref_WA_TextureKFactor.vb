@@ -20,7 +20,7 @@ Public Class Ref_WA_TextureKFactor
     Dim prm_ID As New SqlClient.SqlParameter("@wa_TextureKFactorID", SqlDbType.Int)
     Dim prm_soiltextureid As New SqlClient.SqlParameter("@soilTextureID", SqlDbType.Int)
     Dim prm_crit_k As New SqlClient.SqlParameter("@crit_K", SqlDbType.Decimal, 10, 2)
-    Dim prm_captial_k As New SqlClient.SqlParameter("@capital_K", SqlDbType.Decimal, 10, 2)
+    Dim prm_capital_k As New SqlClient.SqlParameter("@capital_K", SqlDbType.Decimal, 10, 2)
     Dim prm_maint_k As New SqlClient.SqlParameter("@maint_K", SqlDbType.Decimal, 10, 2)
     Dim prm_LastUpdatedDate As New SqlClient.SqlParameter("@LastUpdatedDate", SqlDbType.DateTime)
     Dim prm_UpdateVer As New SqlClient.SqlParameter("@UpdateVer", SqlDbType.Timestamp)
@@ -30,14 +30,14 @@ Public Class Ref_WA_TextureKFactor
     prm_ErrMsg.Direction = ParameterDirection.Output
     prm_Status.Direction = ParameterDirection.ReturnValue
 
-    Dim params() As SqlClient.SqlParameter = {prm_ID, prm_soiltextureid, prm_crit_k, prm_captial_k, prm_maint_k, prm_LastUpdatedDate, prm_UpdateVer, prm_ErrMsg, prm_Status}
+    Dim params() As SqlClient.SqlParameter = {prm_ID, prm_soiltextureid, prm_crit_k, prm_capital_k, prm_maint_k, prm_LastUpdatedDate, prm_UpdateVer, prm_ErrMsg, prm_Status}
 
     ' Column lookups run before the Try, so a column missing from dr raises to the caller instead
     ' of setting m_lastError.
     prm_ID.Value = dr("wa_TextureKFactorID")
     prm_soiltextureid.Value = dr("soilTextureID")
     prm_crit_k.Value = dr("crit_K")
-    prm_captial_k.Value = dr("Capital_K")
+    prm_capital_k.Value = dr("Capital_K")
     prm_maint_k.Value = dr("Maint_k")
     prm_LastUpdatedDate.Value = dr("LastUpdatedDate")
     prm_UpdateVer.Value = dr("UpdateVer")

@@ -51,7 +51,7 @@ Public Class Ref_Sugar_MillByProduct_Credit
         Dim Credit_Rate As New SqlParameter("@Credit_Rate", SqlDbType.Decimal, 18, 2) : Credit_Rate.Value = dr("Credit_Rate")
         Dim ApplyNoNutrient As New SqlParameter("@ApplyNoNutrient", SqlDbType.Bit) : ApplyNoNutrient.Value = dr("ApplyNoNutrient")
 
-        Dim lut As New SqlParameter("@LastUpdatedDate", SqlDbType.DateTime) : lut.Value = dr("LastUpdatedDate")
+        Dim lastUpdatedDate As New SqlParameter("@LastUpdatedDate", SqlDbType.DateTime) : lastUpdatedDate.Value = dr("LastUpdatedDate")
         ' Timestamp is SQL Server rowversion, an 8-byte binary value. The row must carry the bytes
         ' it was read with.
         Dim updateVer As New SqlParameter("@UpdateVer", SqlDbType.Timestamp) : updateVer.Value = dr("UpdateVer")
@@ -72,7 +72,7 @@ Public Class Ref_Sugar_MillByProduct_Credit
         sqlArguments(5) = Nutrient_ID
         sqlArguments(6) = Credit_Rate
         sqlArguments(7) = ApplyNoNutrient
-        sqlArguments(8) = lut
+        sqlArguments(8) = lastUpdatedDate
         sqlArguments(9) = updateVer
         sqlArguments(10) = msg
         sqlArguments(11) = ret
@@ -165,7 +165,7 @@ Public Class Ref_Sugar_NMineralisationIndex
         Dim OC_To As New SqlParameter("@OC_To", SqlDbType.Decimal, 18, 2) : OC_To.Value = dr("OC_To")
         Dim NormalMineralN As New SqlParameter("@NormalMineralN", SqlDbType.Decimal, 18, 2) : NormalMineralN.Value = dr("NormalMineralN")
 
-        Dim lut As New SqlParameter("@LastUpdatedDate", SqlDbType.DateTime) : lut.Value = dr("LastUpdatedDate")
+        Dim lastUpdatedDate As New SqlParameter("@LastUpdatedDate", SqlDbType.DateTime) : lastUpdatedDate.Value = dr("LastUpdatedDate")
         Dim updateVer As New SqlParameter("@UpdateVer", SqlDbType.Timestamp) : updateVer.Value = dr("UpdateVer")
         Dim msg As New SqlParameter("@ErrorMsg", SqlDbType.VarChar, 255) : msg.Direction = ParameterDirection.Output
         Dim ret As New SqlParameter("RETURN_VALUE", SqlDbType.Int) : ret.Direction = ParameterDirection.ReturnValue
@@ -177,7 +177,7 @@ Public Class Ref_Sugar_NMineralisationIndex
         sqlArguments(3) = OC_From
         sqlArguments(4) = OC_To
         sqlArguments(5) = NormalMineralN
-        sqlArguments(6) = lut
+        sqlArguments(6) = lastUpdatedDate
         sqlArguments(7) = updateVer
         sqlArguments(8) = msg
         sqlArguments(9) = ret
@@ -265,7 +265,7 @@ Public Class Ref_Sugar_Phosphorus_AppRate
         Dim Plant_App_Rate As New SqlParameter("@Plant_App_Rate", SqlDbType.Decimal, 18, 2) : Plant_App_Rate.Value = dr("Plant_App_Rate")
         Dim Ratoon_App_Rate As New SqlParameter("@Ratoon_App_Rate", SqlDbType.Decimal, 18, 2) : Ratoon_App_Rate.Value = dr("Ratoon_App_Rate")
 
-        Dim lut As New SqlParameter("@LastUpdatedDate", SqlDbType.DateTime) : lut.Value = dr("LastUpdatedDate")
+        Dim lastUpdatedDate As New SqlParameter("@LastUpdatedDate", SqlDbType.DateTime) : lastUpdatedDate.Value = dr("LastUpdatedDate")
         Dim updateVer As New SqlParameter("@UpdateVer", SqlDbType.Timestamp) : updateVer.Value = dr("UpdateVer")
         Dim msg As New SqlParameter("@ErrorMsg", SqlDbType.VarChar, 255) : msg.Direction = ParameterDirection.Output
         Dim ret As New SqlParameter("RETURN_VALUE", SqlDbType.Int) : ret.Direction = ParameterDirection.ReturnValue
@@ -277,7 +277,7 @@ Public Class Ref_Sugar_Phosphorus_AppRate
         sqlArguments(3) = P_Sorption_Class
         sqlArguments(4) = Plant_App_Rate
         sqlArguments(5) = Ratoon_App_Rate
-        sqlArguments(6) = lut
+        sqlArguments(6) = lastUpdatedDate
         sqlArguments(7) = updateVer
         sqlArguments(8) = msg
         sqlArguments(9) = ret
@@ -360,7 +360,7 @@ Public Class Ref_Sugar_Phosphorus_SorptionClass
         Dim PBI_From As New SqlParameter("@PBI_From", SqlDbType.Decimal, 18, 2) : PBI_From.Value = dr("PBI_From")
         Dim PBI_To As New SqlParameter("@PBI_To", SqlDbType.Decimal, 18, 2) : PBI_To.Value = dr("PBI_To")
 
-        Dim lut As New SqlParameter("@LastUpdatedDate", SqlDbType.DateTime) : lut.Value = dr("LastUpdatedDate")
+        Dim lastUpdatedDate As New SqlParameter("@LastUpdatedDate", SqlDbType.DateTime) : lastUpdatedDate.Value = dr("LastUpdatedDate")
         Dim updateVer As New SqlParameter("@UpdateVer", SqlDbType.Timestamp) : updateVer.Value = dr("UpdateVer")
         Dim msg As New SqlParameter("@ErrorMsg", SqlDbType.VarChar, 255) : msg.Direction = ParameterDirection.Output
         Dim ret As New SqlParameter("RETURN_VALUE", SqlDbType.Int) : ret.Direction = ParameterDirection.ReturnValue
@@ -370,7 +370,7 @@ Public Class Ref_Sugar_Phosphorus_SorptionClass
         sqlArguments(1) = P_Sorption_Class
         sqlArguments(2) = PBI_From
         sqlArguments(3) = PBI_To
-        sqlArguments(4) = lut
+        sqlArguments(4) = lastUpdatedDate
         sqlArguments(5) = updateVer
         sqlArguments(6) = msg
         sqlArguments(7) = ret
@@ -451,7 +451,7 @@ Public Class Ref_Sugar_PlantType
         ' A Description over 50 characters is cut to 50 before it is sent.
         Dim Description As New SqlParameter("@Description", SqlDbType.VarChar, 50) : Description.Value = dr("Description")
 
-        Dim lut As New SqlParameter("@LastUpdatedDate", SqlDbType.DateTime) : lut.Value = dr("LastUpdatedDate")
+        Dim lastUpdatedDate As New SqlParameter("@LastUpdatedDate", SqlDbType.DateTime) : lastUpdatedDate.Value = dr("LastUpdatedDate")
         Dim updateVer As New SqlParameter("@UpdateVer", SqlDbType.Timestamp) : updateVer.Value = dr("UpdateVer")
         Dim msg As New SqlParameter("@ErrorMsg", SqlDbType.VarChar, 255) : msg.Direction = ParameterDirection.Output
         Dim ret As New SqlParameter("RETURN_VALUE", SqlDbType.Int) : ret.Direction = ParameterDirection.ReturnValue
@@ -459,7 +459,7 @@ Public Class Ref_Sugar_PlantType
 
         sqlArguments(0) = Sugar_PlantTypeID
         sqlArguments(1) = Description
-        sqlArguments(2) = lut
+        sqlArguments(2) = lastUpdatedDate
         sqlArguments(3) = updateVer
         sqlArguments(4) = msg
         sqlArguments(5) = ret
