@@ -18,19 +18,19 @@ Public Class Ref_CottonCropType : Inherits ReferenceUpdateTable
     Public Overrides Function updateItem(ByVal isAdd As Boolean, ByVal dr As System.Data.DataRow) As Boolean
 
         'Define parameters for query
-        Dim p1 As New SqlClient.SqlParameter("@CottonCropTypeID", SqlDbType.Int)
-        Dim p2 As New SqlClient.SqlParameter("@Description", SqlDbType.VarChar, 255)
-        Dim p3 As New SqlClient.SqlParameter("@Factor", SqlDbType.Decimal, 18, 4)
-        Dim p4 As New SqlClient.SqlParameter("@UpdateVer", SqlDbType.Timestamp)
-        Dim p5 As New SqlClient.SqlParameter("@ErrorMsg", SqlDbType.VarChar, 255)
-        Dim p6 As New SqlClient.SqlParameter("RETURN_VALUE", SqlDbType.Int)
+        Dim pCottonCropTypeID As New SqlClient.SqlParameter("@CottonCropTypeID", SqlDbType.Int)
+        Dim pDescription As New SqlClient.SqlParameter("@Description", SqlDbType.VarChar, 255)
+        Dim pFactor As New SqlClient.SqlParameter("@Factor", SqlDbType.Decimal, 18, 4)
+        Dim pUpdateVer As New SqlClient.SqlParameter("@UpdateVer", SqlDbType.Timestamp)
+        Dim pErrorMsg As New SqlClient.SqlParameter("@ErrorMsg", SqlDbType.VarChar, 255)
+        Dim pReturnValue As New SqlClient.SqlParameter("RETURN_VALUE", SqlDbType.Int)
 
-        p5.Direction = ParameterDirection.Output
-        p6.Direction = ParameterDirection.ReturnValue
+        pErrorMsg.Direction = ParameterDirection.Output
+        pReturnValue.Direction = ParameterDirection.ReturnValue
 
 
         Dim params() As SqlClient.SqlParameter = _
-         {p1, p2, p3, p4, p5, p6}
+         {pCottonCropTypeID, pDescription, pFactor, pUpdateVer, pErrorMsg, pReturnValue}
         Dim sql As String
 
         ' Add and update take the same parameters; only the procedure name differs.
@@ -41,10 +41,10 @@ Public Class Ref_CottonCropType : Inherits ReferenceUpdateTable
         End If
 
         'load the values into the parameter objects
-        p1.Value = dr.Item("CottonCropTypeID")
-        p2.Value = dr.Item("Description")
-        p3.Value = dr.Item("Factor")
-        p4.Value = dr.Item("UpdateVer")
+        pCottonCropTypeID.Value = dr.Item("CottonCropTypeID")
+        pDescription.Value = dr.Item("Description")
+        pFactor.Value = dr.Item("Factor")
+        pUpdateVer.Value = dr.Item("UpdateVer")
 
         Dim rowsaffected As Integer
 
@@ -57,8 +57,8 @@ Public Class Ref_CottonCropType : Inherits ReferenceUpdateTable
 
             ' Success depends only on the return value, not on the row count. A nonzero value
             ' means the procedure refused the row and left its reason in @ErrorMsg.
-            If p6.Value <> 0 Then
-                m_lastError = p5.Value
+            If pReturnValue.Value <> 0 Then
+                m_lastError = pErrorMsg.Value
                 result = False
             Else
                 result = True
@@ -79,19 +79,19 @@ Public Class Ref_CottonCropType : Inherits ReferenceUpdateTable
 
 
         'Define parameters for query
-        Dim p1 As New SqlClient.SqlParameter("@CottonCropTypeID", SqlDbType.Int)
-        Dim p2 As New SqlClient.SqlParameter("@ErrorMsg", SqlDbType.VarChar, 255)
-        Dim p3 As New SqlClient.SqlParameter("RETURN_VALUE", SqlDbType.Int)
+        Dim pCottonCropTypeID As New SqlClient.SqlParameter("@CottonCropTypeID", SqlDbType.Int)
+        Dim pErrorMsg As New SqlClient.SqlParameter("@ErrorMsg", SqlDbType.VarChar, 255)
+        Dim pReturnValue As New SqlClient.SqlParameter("RETURN_VALUE", SqlDbType.Int)
 
-        p2.Direction = ParameterDirection.Output
-        p3.Direction = ParameterDirection.ReturnValue
+        pErrorMsg.Direction = ParameterDirection.Output
+        pReturnValue.Direction = ParameterDirection.ReturnValue
 
         Dim params() As SqlClient.SqlParameter = _
-            {p1, p2, p3}
+            {pCottonCropTypeID, pErrorMsg, pReturnValue}
 
 
         'load the values into the parameter objects
-        p1.Value = ID
+        pCottonCropTypeID.Value = ID
         Dim rowsaffected As Integer
         Dim sql As String
         Dim result As Boolean
@@ -100,8 +100,8 @@ Public Class Ref_CottonCropType : Inherits ReferenceUpdateTable
             rowsaffected = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, _
                 sql, params)
 
-            If p3.Value <> 0 Then
-                m_lastError = p2.Value
+            If pReturnValue.Value <> 0 Then
+                m_lastError = pErrorMsg.Value
                 result = False
             Else
                 result = True

@@ -15,22 +15,22 @@ Public Class Ref_Crop : Inherits ReferenceUpdateTable
     Public Overrides Function updateItem(ByVal isAdd As Boolean, ByVal dr As System.Data.DataRow) As Boolean
 
         'Define parameters for query
-        Dim p1 As New SqlClient.SqlParameter("@Active", SqlDbType.Bit)
-        Dim p2 As New SqlClient.SqlParameter("@CropID", SqlDbType.Int)
-        Dim p3 As New SqlClient.SqlParameter("@CropTypeID", SqlDbType.Int)
-        Dim p4 As New SqlClient.SqlParameter("@Description", SqlDbType.VarChar, 255)
-        Dim p5 As New SqlClient.SqlParameter("@UpdateVer", SqlDbType.Timestamp)
-        Dim p6 As New SqlClient.SqlParameter("@ErrorMsg", SqlDbType.VarChar, 255)
-        Dim p7 As New SqlClient.SqlParameter("RETURN_VALUE", SqlDbType.Int)
+        Dim pActive As New SqlClient.SqlParameter("@Active", SqlDbType.Bit)
+        Dim pCropID As New SqlClient.SqlParameter("@CropID", SqlDbType.Int)
+        Dim pCropTypeID As New SqlClient.SqlParameter("@CropTypeID", SqlDbType.Int)
+        Dim pDescription As New SqlClient.SqlParameter("@Description", SqlDbType.VarChar, 255)
+        Dim pUpdateVer As New SqlClient.SqlParameter("@UpdateVer", SqlDbType.Timestamp)
+        Dim pErrorMsg As New SqlClient.SqlParameter("@ErrorMsg", SqlDbType.VarChar, 255)
+        Dim pReturnValue As New SqlClient.SqlParameter("RETURN_VALUE", SqlDbType.Int)
 
-        p6.Direction = ParameterDirection.Output
-        p7.Direction = ParameterDirection.ReturnValue
+        pErrorMsg.Direction = ParameterDirection.Output
+        pReturnValue.Direction = ParameterDirection.ReturnValue
 
 
-        ' The array order does not follow the p1..p7 numbering: Active is p1 but comes fifth. Each
-        ' value must go into the variable whose parameter name matches its column.
+        ' The array order does not follow the declarations: Active is declared first but comes
+        ' fifth. Each value must go into the variable whose parameter name matches its column.
         Dim params() As SqlClient.SqlParameter = _
-         {p2, p3, p4, p5, p1, p6, p7}
+         {pCropID, pCropTypeID, pDescription, pUpdateVer, pActive, pErrorMsg, pReturnValue}
         Dim sql As String
 
         If isAdd Then
@@ -40,12 +40,12 @@ Public Class Ref_Crop : Inherits ReferenceUpdateTable
         End If
 
         'load the values into the parameter objects
-        p2.Value = dr.Item("CropID")
-        p3.Value = dr.Item("CropTypeID")
-        p4.Value = dr.Item("Description")
-        p5.Value = dr.Item("UpdateVer")
+        pCropID.Value = dr.Item("CropID")
+        pCropTypeID.Value = dr.Item("CropTypeID")
+        pDescription.Value = dr.Item("Description")
+        pUpdateVer.Value = dr.Item("UpdateVer")
         ' A DBNull in the row is sent as SQL NULL and left to the procedure to accept or reject.
-        p1.Value = dr.Item("Active")
+        pActive.Value = dr.Item("Active")
         Dim rowsaffected As Integer
         Dim result As Boolean
 
@@ -56,8 +56,8 @@ Public Class Ref_Crop : Inherits ReferenceUpdateTable
 
             ' A nonzero return value means the procedure refused the row; its reason comes back in
             ' @ErrorMsg, at most 255 characters.
-            If p7.Value <> 0 Then
-                m_lastError = p6.Value
+            If pReturnValue.Value <> 0 Then
+                m_lastError = pErrorMsg.Value
                 result = False
             Else
                 result = True
@@ -74,18 +74,18 @@ Public Class Ref_Crop : Inherits ReferenceUpdateTable
 
 
         'Define parameters for query
-        Dim p1 As New SqlClient.SqlParameter("@CropID", SqlDbType.Int)
-        Dim p2 As New SqlClient.SqlParameter("@ErrorMsg", SqlDbType.VarChar, 255)
-        Dim p3 As New SqlClient.SqlParameter("RETURN_VALUE", SqlDbType.Int)
+        Dim pCropID As New SqlClient.SqlParameter("@CropID", SqlDbType.Int)
+        Dim pErrorMsg As New SqlClient.SqlParameter("@ErrorMsg", SqlDbType.VarChar, 255)
+        Dim pReturnValue As New SqlClient.SqlParameter("RETURN_VALUE", SqlDbType.Int)
 
-        p2.Direction = ParameterDirection.Output
-        p3.Direction = ParameterDirection.ReturnValue
+        pErrorMsg.Direction = ParameterDirection.Output
+        pReturnValue.Direction = ParameterDirection.ReturnValue
         Dim params() As SqlClient.SqlParameter = _
-            {p1, p2, p3}
+            {pCropID, pErrorMsg, pReturnValue}
 
 
         'load the values into the parameter objects
-        p1.Value = ID
+        pCropID.Value = ID
         Dim rowsaffected As Integer
         Dim sql As String
         Dim result As Boolean
@@ -94,8 +94,8 @@ Public Class Ref_Crop : Inherits ReferenceUpdateTable
             rowsaffected = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, _
                 sql, params)
 
-            If p3.Value <> 0 Then
-                m_lastError = p2.Value
+            If pReturnValue.Value <> 0 Then
+                m_lastError = pErrorMsg.Value
                 result = False
             Else
                 result = True

@@ -15,25 +15,25 @@ Public Class Ref_CropType : Inherits ReferenceUpdateTable
     Public Overrides Function updateItem(ByVal isAdd As Boolean, ByVal dr As System.Data.DataRow) As Boolean
 
         'Define parameters for query
-        Dim p1 As New SqlClient.SqlParameter("@AgeUnit", SqlDbType.VarChar, 50)
-        Dim p2 As New SqlClient.SqlParameter("@Description", SqlDbType.VarChar, 255)
-        Dim p3 As New SqlClient.SqlParameter("@CropTypeID", SqlDbType.Int)
-        Dim p4 As New SqlClient.SqlParameter("@Active", SqlDbType.Bit)
-        Dim p5 As New SqlClient.SqlParameter("@ErrorMsg", SqlDbType.VarChar, 255)
-        Dim p6 As New SqlClient.SqlParameter("@UpdateVer", SqlDbType.Timestamp)
+        Dim pAgeUnit As New SqlClient.SqlParameter("@AgeUnit", SqlDbType.VarChar, 50)
+        Dim pDescription As New SqlClient.SqlParameter("@Description", SqlDbType.VarChar, 255)
+        Dim pCropTypeID As New SqlClient.SqlParameter("@CropTypeID", SqlDbType.Int)
+        Dim pActive As New SqlClient.SqlParameter("@Active", SqlDbType.Bit)
+        Dim pErrorMsg As New SqlClient.SqlParameter("@ErrorMsg", SqlDbType.VarChar, 255)
+        Dim pUpdateVer As New SqlClient.SqlParameter("@UpdateVer", SqlDbType.Timestamp)
         ' YieldUnit is sent as an integer while AgeUnit is text. A YieldUnit value that cannot
         ' convert fails during execution and is caught below.
-        Dim p7 As New SqlClient.SqlParameter("@YieldUnit", SqlDbType.Int)
-        Dim p8 As New SqlClient.SqlParameter("RETURN_VALUE", SqlDbType.Int)
+        Dim pYieldUnit As New SqlClient.SqlParameter("@YieldUnit", SqlDbType.Int)
+        Dim pReturnValue As New SqlClient.SqlParameter("RETURN_VALUE", SqlDbType.Int)
 
-        p5.Direction = ParameterDirection.Output
-        p8.Direction = ParameterDirection.ReturnValue
+        pErrorMsg.Direction = ParameterDirection.Output
+        pReturnValue.Direction = ParameterDirection.ReturnValue
 
 
-        ' The array order differs from the p1..p8 numbering. Each value must be loaded into the
+        ' The array order differs from the declaration order. Each value must be loaded into the
         ' variable whose parameter name matches its column, not by position.
         Dim params() As SqlClient.SqlParameter = _
-         {p3, p2, p1, p7, p6, p4, p5, p8}
+         {pCropTypeID, pDescription, pAgeUnit, pYieldUnit, pUpdateVer, pActive, pErrorMsg, pReturnValue}
         Dim sql As String
 
         If isAdd Then
@@ -43,12 +43,12 @@ Public Class Ref_CropType : Inherits ReferenceUpdateTable
         End If
 
         'load the values into the parameter objects
-        p3.Value = dr.Item("CropTypeID")
-        p2.Value = dr.Item("Description")
-        p1.Value = dr.Item("AgeUnit")
-        p7.Value = dr.Item("YieldUnit")
-        p6.Value = dr.Item("UpdateVer")
-        p4.Value = dr.Item("Active")
+        pCropTypeID.Value = dr.Item("CropTypeID")
+        pDescription.Value = dr.Item("Description")
+        pAgeUnit.Value = dr.Item("AgeUnit")
+        pYieldUnit.Value = dr.Item("YieldUnit")
+        pUpdateVer.Value = dr.Item("UpdateVer")
+        pActive.Value = dr.Item("Active")
 
         Dim rowsaffected As Integer
 
@@ -61,8 +61,8 @@ Public Class Ref_CropType : Inherits ReferenceUpdateTable
 
             ' Success depends only on the return value; a nonzero value puts the procedure's
             ' @ErrorMsg into m_lastError.
-            If p8.Value <> 0 Then
-                m_lastError = p5.Value
+            If pReturnValue.Value <> 0 Then
+                m_lastError = pErrorMsg.Value
                 result = False
             Else
                 result = True
@@ -81,18 +81,18 @@ Public Class Ref_CropType : Inherits ReferenceUpdateTable
 
 
         'Define parameters for query
-        Dim p1 As New SqlClient.SqlParameter("@CropTypeID", SqlDbType.Int)
-        Dim p2 As New SqlClient.SqlParameter("@ErrorMsg", SqlDbType.VarChar, 255)
-        Dim p3 As New SqlClient.SqlParameter("RETURN_VALUE", SqlDbType.Int)
+        Dim pCropTypeID As New SqlClient.SqlParameter("@CropTypeID", SqlDbType.Int)
+        Dim pErrorMsg As New SqlClient.SqlParameter("@ErrorMsg", SqlDbType.VarChar, 255)
+        Dim pReturnValue As New SqlClient.SqlParameter("RETURN_VALUE", SqlDbType.Int)
 
-        p2.Direction = ParameterDirection.Output
-        p3.Direction = ParameterDirection.ReturnValue
+        pErrorMsg.Direction = ParameterDirection.Output
+        pReturnValue.Direction = ParameterDirection.ReturnValue
         Dim params() As SqlClient.SqlParameter = _
-            {p1, p2, p3}
+            {pCropTypeID, pErrorMsg, pReturnValue}
 
 
         'load the values into the parameter objects
-        p1.Value = ID
+        pCropTypeID.Value = ID
         Dim rowsaffected As Integer
         Dim sql As String
         Dim result As Boolean
@@ -101,8 +101,8 @@ Public Class Ref_CropType : Inherits ReferenceUpdateTable
             rowsaffected = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, _
                 sql, params)
 
-            If p3.Value <> 0 Then
-                m_lastError = p2.Value
+            If pReturnValue.Value <> 0 Then
+                m_lastError = pErrorMsg.Value
                 result = False
             Else
                 result = True

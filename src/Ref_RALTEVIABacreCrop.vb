@@ -15,23 +15,22 @@ Public Class Ref_RALTEVIABacreCrop : Inherits ReferenceUpdateTable
     Public Overrides Function updateItem(ByVal isAdd As Boolean, ByVal dr As System.Data.DataRow) As Boolean
 
         'Define parameters for query
-        Dim p2 As New SqlClient.SqlParameter("@RALTEVIABacreCropID", SqlDbType.Int)
+        Dim pRALTEVIABacreCropID As New SqlClient.SqlParameter("@RALTEVIABacreCropID", SqlDbType.Int)
         ' Description is sized at 50 here, not 255 as in Ref_Crop; SqlClient cuts longer input to
         ' that size.
-        Dim p3 As New SqlClient.SqlParameter("@Description", SqlDbType.VarChar, 50)
-        Dim p4 As New SqlClient.SqlParameter("@CropID", SqlDbType.Int)
-        Dim p5 As New SqlClient.SqlParameter("@EvaluationID", SqlDbType.Int)
-        Dim p6 As New SqlClient.SqlParameter("@UpdateVer", SqlDbType.Timestamp)
-        Dim p7 As New SqlClient.SqlParameter("@ErrorMsg", SqlDbType.VarChar, 255)
-        Dim p8 As New SqlClient.SqlParameter("RETURN_VALUE", SqlDbType.Int)
+        Dim pDescription As New SqlClient.SqlParameter("@Description", SqlDbType.VarChar, 50)
+        Dim pCropID As New SqlClient.SqlParameter("@CropID", SqlDbType.Int)
+        Dim pEvaluationID As New SqlClient.SqlParameter("@EvaluationID", SqlDbType.Int)
+        Dim pUpdateVer As New SqlClient.SqlParameter("@UpdateVer", SqlDbType.Timestamp)
+        Dim pErrorMsg As New SqlClient.SqlParameter("@ErrorMsg", SqlDbType.VarChar, 255)
+        Dim pReturnValue As New SqlClient.SqlParameter("RETURN_VALUE", SqlDbType.Int)
 
-        p7.Direction = ParameterDirection.Output
-        p8.Direction = ParameterDirection.ReturnValue
+        pErrorMsg.Direction = ParameterDirection.Output
+        pReturnValue.Direction = ParameterDirection.ReturnValue
 
 
-        ' The numbering starts at p2, and the array follows that order.
         Dim params() As SqlClient.SqlParameter = _
-         {p2, p3, p4, p5, p6, p7, p8}
+         {pRALTEVIABacreCropID, pDescription, pCropID, pEvaluationID, pUpdateVer, pErrorMsg, pReturnValue}
         Dim sql As String
 
         If isAdd Then
@@ -41,11 +40,11 @@ Public Class Ref_RALTEVIABacreCrop : Inherits ReferenceUpdateTable
         End If
 
         'load the values into the parameter objects
-        p2.Value = dr.Item("RALTEVIABacreCropID")
-        p3.Value = dr.Item("Description")
-        p4.Value = dr.Item("CropID")
-        p5.Value = dr.Item("EvaluationID")
-        p6.Value = dr.Item("UpdateVer")
+        pRALTEVIABacreCropID.Value = dr.Item("RALTEVIABacreCropID")
+        pDescription.Value = dr.Item("Description")
+        pCropID.Value = dr.Item("CropID")
+        pEvaluationID.Value = dr.Item("EvaluationID")
+        pUpdateVer.Value = dr.Item("UpdateVer")
 
         Dim rowsaffected As Integer
         Dim result As Boolean
@@ -57,8 +56,8 @@ Public Class Ref_RALTEVIABacreCrop : Inherits ReferenceUpdateTable
 
             ' A nonzero return value means the procedure refused the row and left its reason in
             ' @ErrorMsg, at most 255 characters.
-            If p8.Value <> 0 Then
-                m_lastError = p7.Value
+            If pReturnValue.Value <> 0 Then
+                m_lastError = pErrorMsg.Value
                 result = False
             Else
                 result = True
@@ -82,18 +81,18 @@ Public Class Ref_RALTEVIABacreCrop : Inherits ReferenceUpdateTable
 
 
         'Define parameters for query
-        Dim p1 As New SqlClient.SqlParameter("@RALTEVIABacreCropID", SqlDbType.Int)
-        Dim p2 As New SqlClient.SqlParameter("@ErrorMsg", SqlDbType.VarChar, 255)
-        Dim p3 As New SqlClient.SqlParameter("RETURN_VALUE", SqlDbType.Int)
+        Dim pRALTEVIABacreCropID As New SqlClient.SqlParameter("@RALTEVIABacreCropID", SqlDbType.Int)
+        Dim pErrorMsg As New SqlClient.SqlParameter("@ErrorMsg", SqlDbType.VarChar, 255)
+        Dim pReturnValue As New SqlClient.SqlParameter("RETURN_VALUE", SqlDbType.Int)
 
-        p2.Direction = ParameterDirection.Output
-        p3.Direction = ParameterDirection.ReturnValue
+        pErrorMsg.Direction = ParameterDirection.Output
+        pReturnValue.Direction = ParameterDirection.ReturnValue
         Dim params() As SqlClient.SqlParameter = _
-            {p1, p2, p3}
+            {pRALTEVIABacreCropID, pErrorMsg, pReturnValue}
 
 
         'load the values into the parameter objects
-        p1.Value = ID
+        pRALTEVIABacreCropID.Value = ID
         Dim rowsaffected As Integer
         Dim sql As String
         Dim result As Boolean
@@ -102,8 +101,8 @@ Public Class Ref_RALTEVIABacreCrop : Inherits ReferenceUpdateTable
             rowsaffected = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, _
                 sql, params)
 
-            If p3.Value <> 0 Then
-                m_lastError = p2.Value
+            If pReturnValue.Value <> 0 Then
+                m_lastError = pErrorMsg.Value
                 result = False
             Else
                 result = True

@@ -15,22 +15,22 @@ Public Class Ref_RALTEVIABacreHortiType : Inherits ReferenceUpdateTable
     Public Overrides Function updateItem(ByVal isAdd As Boolean, ByVal dr As System.Data.DataRow) As Boolean
 
         'Define parameters for query
-        Dim p1 As New SqlClient.SqlParameter("@RALTEVIABacreHortiTypeID", SqlDbType.Int)
+        Dim pRALTEVIABacreHortiTypeID As New SqlClient.SqlParameter("@RALTEVIABacreHortiTypeID", SqlDbType.Int)
         ' Description is sized at 50; SqlClient cuts longer input to that size.
-        Dim p2 As New SqlClient.SqlParameter("@Description", SqlDbType.VarChar, 50)
+        Dim pDescription As New SqlClient.SqlParameter("@Description", SqlDbType.VarChar, 50)
         ' No size is given, so SqlClient takes the length from the value in each row.
-        Dim p3 As New SqlClient.SqlParameter("@BacreHortiType", SqlDbType.Char)
-        Dim p4 As New SqlClient.SqlParameter("@Active", SqlDbType.Bit)
-        Dim p5 As New SqlClient.SqlParameter("@UpdateVer", SqlDbType.Timestamp)
-        Dim p6 As New SqlClient.SqlParameter("@ErrorMsg", SqlDbType.VarChar, 255)
-        Dim p7 As New SqlClient.SqlParameter("RETURN_VALUE", SqlDbType.Int)
+        Dim pBacreHortiType As New SqlClient.SqlParameter("@BacreHortiType", SqlDbType.Char)
+        Dim pActive As New SqlClient.SqlParameter("@Active", SqlDbType.Bit)
+        Dim pUpdateVer As New SqlClient.SqlParameter("@UpdateVer", SqlDbType.Timestamp)
+        Dim pErrorMsg As New SqlClient.SqlParameter("@ErrorMsg", SqlDbType.VarChar, 255)
+        Dim pReturnValue As New SqlClient.SqlParameter("RETURN_VALUE", SqlDbType.Int)
 
-        p6.Direction = ParameterDirection.Output
-        p7.Direction = ParameterDirection.ReturnValue
+        pErrorMsg.Direction = ParameterDirection.Output
+        pReturnValue.Direction = ParameterDirection.ReturnValue
 
 
         Dim params() As SqlClient.SqlParameter = _
-         {p1, p2, p3, p4, p5, p6, p7}
+         {pRALTEVIABacreHortiTypeID, pDescription, pBacreHortiType, pActive, pUpdateVer, pErrorMsg, pReturnValue}
         Dim sql As String
 
         If isAdd Then
@@ -40,11 +40,11 @@ Public Class Ref_RALTEVIABacreHortiType : Inherits ReferenceUpdateTable
         End If
 
         'load the values into the parameter objects
-        p1.Value = dr.Item("RALTEVIABacreHortiTypeID")
-        p2.Value = dr.Item("Description")
-        p3.Value = dr.Item("BacreHortiType")
-        p4.Value = dr.Item("Active")
-        p5.Value = dr.Item("UpdateVer")
+        pRALTEVIABacreHortiTypeID.Value = dr.Item("RALTEVIABacreHortiTypeID")
+        pDescription.Value = dr.Item("Description")
+        pBacreHortiType.Value = dr.Item("BacreHortiType")
+        pActive.Value = dr.Item("Active")
+        pUpdateVer.Value = dr.Item("UpdateVer")
 
         Dim rowsaffected As Integer
         Dim result As Boolean
@@ -56,8 +56,8 @@ Public Class Ref_RALTEVIABacreHortiType : Inherits ReferenceUpdateTable
 
             ' Success depends only on the return value, not on the row count; a nonzero value
             ' copies @ErrorMsg into m_lastError.
-            If p7.Value <> 0 Then
-                m_lastError = p6.Value
+            If pReturnValue.Value <> 0 Then
+                m_lastError = pErrorMsg.Value
                 result = False
             Else
                 result = True
@@ -79,18 +79,18 @@ Public Class Ref_RALTEVIABacreHortiType : Inherits ReferenceUpdateTable
 
 
         'Define parameters for query
-        Dim p1 As New SqlClient.SqlParameter("@RALTEVIABacreHortiTypeID", SqlDbType.Int)
-        Dim p2 As New SqlClient.SqlParameter("@ErrorMsg", SqlDbType.VarChar, 255)
-        Dim p3 As New SqlClient.SqlParameter("RETURN_VALUE", SqlDbType.Int)
+        Dim pRALTEVIABacreHortiTypeID As New SqlClient.SqlParameter("@RALTEVIABacreHortiTypeID", SqlDbType.Int)
+        Dim pErrorMsg As New SqlClient.SqlParameter("@ErrorMsg", SqlDbType.VarChar, 255)
+        Dim pReturnValue As New SqlClient.SqlParameter("RETURN_VALUE", SqlDbType.Int)
 
-        p2.Direction = ParameterDirection.Output
-        p3.Direction = ParameterDirection.ReturnValue
+        pErrorMsg.Direction = ParameterDirection.Output
+        pReturnValue.Direction = ParameterDirection.ReturnValue
         Dim params() As SqlClient.SqlParameter = _
-            {p1, p2, p3}
+            {pRALTEVIABacreHortiTypeID, pErrorMsg, pReturnValue}
 
 
         'load the values into the parameter objects
-        p1.Value = ID
+        pRALTEVIABacreHortiTypeID.Value = ID
         Dim rowsaffected As Integer
         Dim sql As String
         Dim result As Boolean
@@ -99,8 +99,8 @@ Public Class Ref_RALTEVIABacreHortiType : Inherits ReferenceUpdateTable
             rowsaffected = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, _
                 sql, params)
 
-            If p3.Value <> 0 Then
-                m_lastError = p2.Value
+            If pReturnValue.Value <> 0 Then
+                m_lastError = pErrorMsg.Value
                 result = False
             Else
                 result = True

@@ -15,20 +15,20 @@ Public Class Ref_RALTEVIABacrePlantPart : Inherits ReferenceUpdateTable
     Public Overrides Function updateItem(ByVal isAdd As Boolean, ByVal dr As System.Data.DataRow) As Boolean
 
         'Define parameters for query
-        Dim p1 As New SqlClient.SqlParameter("@RALTEVIABacrePlantPartID", SqlDbType.Int)
+        Dim pRALTEVIABacrePlantPartID As New SqlClient.SqlParameter("@RALTEVIABacrePlantPartID", SqlDbType.Int)
         ' Description is sized at 50; SqlClient cuts longer input to that size.
-        Dim p2 As New SqlClient.SqlParameter("@Description", SqlDbType.VarChar, 50)
+        Dim pDescription As New SqlClient.SqlParameter("@Description", SqlDbType.VarChar, 50)
         ' UpdateVer goes to the procedure as a rowversion value read from the row.
-        Dim p3 As New SqlClient.SqlParameter("@UpdateVer", SqlDbType.Timestamp)
-        Dim p4 As New SqlClient.SqlParameter("@ErrorMsg", SqlDbType.VarChar, 255)
-        Dim p5 As New SqlClient.SqlParameter("RETURN_VALUE", SqlDbType.Int)
+        Dim pUpdateVer As New SqlClient.SqlParameter("@UpdateVer", SqlDbType.Timestamp)
+        Dim pErrorMsg As New SqlClient.SqlParameter("@ErrorMsg", SqlDbType.VarChar, 255)
+        Dim pReturnValue As New SqlClient.SqlParameter("RETURN_VALUE", SqlDbType.Int)
 
-        p4.Direction = ParameterDirection.Output
-        p5.Direction = ParameterDirection.ReturnValue
+        pErrorMsg.Direction = ParameterDirection.Output
+        pReturnValue.Direction = ParameterDirection.ReturnValue
 
 
         Dim params() As SqlClient.SqlParameter = _
-         {p1, p2, p3, p4, p5}
+         {pRALTEVIABacrePlantPartID, pDescription, pUpdateVer, pErrorMsg, pReturnValue}
         Dim sql As String
 
         If isAdd Then
@@ -38,9 +38,9 @@ Public Class Ref_RALTEVIABacrePlantPart : Inherits ReferenceUpdateTable
         End If
 
         'load the values into the parameter objects
-        p1.Value = dr.Item("RALTEVIABacrePlantPartID")
-        p2.Value = dr.Item("Description")
-        p3.Value = dr.Item("UpdateVer")
+        pRALTEVIABacrePlantPartID.Value = dr.Item("RALTEVIABacrePlantPartID")
+        pDescription.Value = dr.Item("Description")
+        pUpdateVer.Value = dr.Item("UpdateVer")
 
         Dim rowsaffected As Integer
         Dim result As Boolean
@@ -52,8 +52,8 @@ Public Class Ref_RALTEVIABacrePlantPart : Inherits ReferenceUpdateTable
 
             ' A nonzero return value means the procedure refused the row; its reason comes back in
             ' @ErrorMsg, at most 255 characters.
-            If p5.Value <> 0 Then
-                m_lastError = p4.Value
+            If pReturnValue.Value <> 0 Then
+                m_lastError = pErrorMsg.Value
                 result = False
             Else
                 result = True
@@ -75,18 +75,18 @@ Public Class Ref_RALTEVIABacrePlantPart : Inherits ReferenceUpdateTable
 
 
         'Define parameters for query
-        Dim p1 As New SqlClient.SqlParameter("@RALTEVIABacrePlantPartID", SqlDbType.Int)
-        Dim p2 As New SqlClient.SqlParameter("@ErrorMsg", SqlDbType.VarChar, 255)
-        Dim p3 As New SqlClient.SqlParameter("RETURN_VALUE", SqlDbType.Int)
+        Dim pRALTEVIABacrePlantPartID As New SqlClient.SqlParameter("@RALTEVIABacrePlantPartID", SqlDbType.Int)
+        Dim pErrorMsg As New SqlClient.SqlParameter("@ErrorMsg", SqlDbType.VarChar, 255)
+        Dim pReturnValue As New SqlClient.SqlParameter("RETURN_VALUE", SqlDbType.Int)
 
-        p2.Direction = ParameterDirection.Output
-        p3.Direction = ParameterDirection.ReturnValue
+        pErrorMsg.Direction = ParameterDirection.Output
+        pReturnValue.Direction = ParameterDirection.ReturnValue
         Dim params() As SqlClient.SqlParameter = _
-            {p1, p2, p3}
+            {pRALTEVIABacrePlantPartID, pErrorMsg, pReturnValue}
 
 
         'load the values into the parameter objects
-        p1.Value = ID
+        pRALTEVIABacrePlantPartID.Value = ID
         Dim rowsaffected As Integer
         Dim sql As String
         Dim result As Boolean
@@ -95,8 +95,8 @@ Public Class Ref_RALTEVIABacrePlantPart : Inherits ReferenceUpdateTable
             rowsaffected = SqlHelper.ExecuteNonQuery(m_cnn, CommandType.StoredProcedure, _
                 sql, params)
 
-            If p3.Value <> 0 Then
-                m_lastError = p2.Value
+            If pReturnValue.Value <> 0 Then
+                m_lastError = pErrorMsg.Value
                 result = False
             Else
                 result = True
